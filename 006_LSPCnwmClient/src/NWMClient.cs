@@ -13,7 +13,7 @@ namespace LSPCnwmClient
     public partial class NWMClient : Form
     {
         private string inFile = string.Empty;
-        private const string requestURL = "https://hydro-service.example/hms/rest/api/hydrology/streamflow";
+        private static readonly string requestURL = Properties.Settings.Default.requestURL;
         private System.DateTime BegDate, EndDate;
         private string comid, timeres;
         private string cacheFolder, nwmFolder, nwmFile;
@@ -87,6 +87,7 @@ namespace LSPCnwmClient
                 UpdateStatus("Processing NWM flow year " + crYear.ToString() + " for " + comid.ToString());
                 SortedDictionary<DateTime, string> tseries = new SortedDictionary<DateTime, string>();
                 tseries = QueryNWM(subBegDate, subEndDate, comid, "nwm", timeres);
+                if (tseries == null) Environment.Exit(1); // the failed call was reported; no cache file is written
                 Console.WriteLine("NumSeries=" + tseries.Count.ToString());
                 AddNWMFlowToDataset(tseries);
                 tseries = null;
@@ -145,7 +146,7 @@ namespace LSPCnwmClient
         /// <summary>
         /// Activated fires every time the form gains focus. The File.Exists check makes later
         /// activations do nothing once the series has been written. If the file is already cached,
-        /// no download happens.
+        /// no download happens and the form closes.
         /// </summary>
         private void NWMClient_Activated(object sender, EventArgs e)
         {
@@ -157,6 +158,7 @@ namespace LSPCnwmClient
                 this.Close();
                 base.Dispose();
             }
+            else this.Close();
         }
 
         private void SetFolderPaths()

@@ -12,5 +12,14 @@ namespace LSPCnwmClient.Properties {
                 return defaultInstance;
             }
         }
+        
+        [global::System.Configuration.ApplicationScopedSettingAttribute()]
+        [global::System.Diagnostics.DebuggerNonUserCodeAttribute()]
+        [global::System.Configuration.DefaultSettingValueAttribute("https://hydro-service.example/hms/rest/api/hydrology/streamflow")]
+        public string requestURL {
+            get {
+                return ((string)(this["requestURL"]));
+            }
+        }
     }
 }
