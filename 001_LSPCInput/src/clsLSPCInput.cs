@@ -160,11 +160,8 @@ namespace LSPCInput
                 do
                 {
                     input = strmLSPCInput.ReadLine();
-                    // Every line is split before any marker is checked, so a blank line leaves the
-                    // array empty and arrForRead[0] throws, which ends the whole read through the
-                    // catch block.
                     string[] arrForRead = input.Split(delimiters, StringSplitOptions.RemoveEmptyEntries);
-                    string strTmp = arrForRead[0].ToString().Trim();
+                    string strTmp = arrForRead.Length > 0 ? arrForRead[0].ToString().Trim() : string.Empty;
                     if (input.Contains("c wfileid   wfilename   wparamnum   wparamid"))
                     {
                         dictWeather.Clear();
@@ -362,6 +359,7 @@ namespace LSPCInput
                 {
                     input = strmLSPCInput.ReadLine();
                     string[] strInput2 = input.Split(delimiters, StringSplitOptions.RemoveEmptyEntries);
+                    if (strInput2.Length == 0) strInput2 = new string[] { string.Empty };
                     // Only the output folder is replaced and the weather folder is kept; the
                     // rebuilt line is tab separated and drops any fields after the second.
                     if (strInput2[0].Trim().Equals("c30"))
@@ -457,6 +455,7 @@ namespace LSPCInput
                 {
                     input = strmLSPCInput.ReadLine();
                     strInput2 = input.Split(delimiters, StringSplitOptions.RemoveEmptyEntries);
+                    if (strInput2.Length == 0) strInput2 = new string[] { string.Empty };
                     if (strInput2[0].Trim().Equals("c30"))
                     {
                         strmLSPCOutput.WriteLine(input);
