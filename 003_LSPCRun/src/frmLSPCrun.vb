@@ -144,6 +144,8 @@ Public Class frmLSPCrun
         row(1) = OutFolder
         tblLSPCInp.Rows.Add(row)
         lstOutFolder.Add(OutFolder)
+        ' Mono raises no RowsAdded for a row added to the bound table, so the buttons are set here too.
+        Call dgvInput_RowsAdded(dgvInput, Nothing)
         row = Nothing
 
     End Sub
@@ -165,9 +167,9 @@ Public Class frmLSPCrun
             procLSPC.Start()
 
 
-            ' ProcName is replaced by the started process's name. CheckRunningModel relies on this
-            ' instead of the initial value.
-            ProcName = procLSPC.ProcessName.ToString
+            ' ProcName is replaced by the started process's name while it runs (a model that has
+            ' already finished has none). CheckRunningModel relies on this instead of the initial value.
+            If Not procLSPC.HasExited Then ProcName = procLSPC.ProcessName.ToString
             ProcID = procLSPC.Id
             Debug.WriteLine("Process Name =" & ProcName)
             Debug.WriteLine("Process Handle =" & procLSPC.Handle.ToString)
@@ -182,13 +184,14 @@ Public Class frmLSPCrun
     End Sub
 
     ''' <summary>
-    ''' This polls the whole process list with no delay or timeout. It returns only once a matching
-    ''' name is seen.
+    ''' This polls the whole process list with no delay or timeout. It returns once a matching
+    ''' name is seen, or at once when the started model is no longer listed.
     ''' </summary>
     Private Sub CheckRunningModel()
         Dim modelRunning As Boolean = False
         Do Until modelRunning
             Dim processlist() As Process = Process.GetProcesses()
+            If Not processlist.Any(Function(p) p.Id = ProcID) Then Return
             For Each theprocess As Process In processlist
                 Debug.WriteLine("Process name = " & theprocess.ProcessName)
                 If theprocess.ProcessName.Contains(ProcName) Then

@@ -1,0 +1,121 @@
+Imports System.IO
+Imports Xunit
+
+''' <summary>
+''' frmLSPCrun's jobs, through the program's own window: queue input files, and run the model on them.
+''' Each test writes its own small model input (.inp) and weather (.air) files in a temporary folder.
+''' </summary>
+Public Class LSPCRunTests
+
+    Shared Function NewFolder() As String
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "lspcrun" & Guid.NewGuid().ToString("N").Substring(0, 8))
+        Directory.CreateDirectory(Path.Combine(dir, "met"))
+        Return dir
+    End Function
+
+    ''' <summary>An input file for one subbasin with two land uses, ten days in January 2005.</summary>
+    Shared Function WriteInput(dir As String, name As String, outDir As String) As String
+        Dim air As String = Path.Combine(dir, "met", "air1.air")
+        If Not File.Exists(air) Then
+            Dim lines As New List(Of String) From {"1    Weather data for the test", "1    Date/time                      Values", "1   "}
+            For d As Integer = 1 To 10
+                lines.Add(String.Join(vbTab, "1", "2005", "1", d.ToString(), "24", "0", If(d Mod 3 = 0, "1.20", "0.00"), "0.08", "45.0", "0", "0", "0", "0"))
+            Next
+            File.WriteAllLines(air, lines)
+        End If
+        Dim inp As String = Path.Combine(dir, name)
+        File.WriteAllLines(inp, {
+            "c wfileid   wfilename   wparamnum   wparamid", "1   air1.air   7   1", "c" & New String("-"c, 54),
+            "c30 output file path", outDir & "   " & Path.Combine(dir, "met") & "/",
+            "c nsws   nrch    nrgroup    nlgroup    nlandp", "1   1   1   1   2",
+            "c mstart   mend    deltm mostart    moend   optlevel", "0 0 60 1/1/2005 1/10/2005 1",
+            "c subbasin   defid   nwst  wst1   wt1   wst2   wt2", "101 1 1 1 1.0 0 0",
+            "c deluid  deluname  premult  petmult", "1 Forest 1 1", "2 Urban 1 1",
+            "c90  land use", "c", "c", "c", "c", "c", "c", "c", "c", "c", "c", "c",
+            "101 1 Forest 1 40.0 0 0", "101 2 Urban 2 10.0 0 0"})
+        Return inp
+    End Function
+
+    ' ---- queue: add an input file and see its output folder, refuse a duplicate, delete a row, clear
+    <Fact>
+    Public Sub QueueInputFiles()
+        Dim dir As String = NewFolder()
+        WriteInput(dir, "a.inp", Path.Combine(dir, "outA") & "/")
+        WriteInput(dir, "b.inp", Path.Combine(dir, "outB") & "/")
+        AppDriver.Run(NameOf(QueueScript), dir)
+        Directory.Delete(dir, True)
+    End Sub
+
+    Public Shared Sub QueueScript()
+        Dim dir As String = AppDriver.Data(0)
+        Dim a As String = Path.Combine(dir, "a.inp"), b As String = Path.Combine(dir, "b.inp")
+
+        AppDriver.Later(Sub() AppDriver.Click("btnAdd"))
+        AppDriver.AnswerOpenFile(a)
+        Assert.Equal({a & "|" & Path.Combine(dir, "outA") & "/"}, AppDriver.Rows())
+
+        AppDriver.Later(Sub() AppDriver.Click("btnAdd"))
+        AppDriver.AnswerOpenFile(a)
+        AppDriver.AnswerMessage()           ' duplicate input file
+        Assert.Single(AppDriver.Rows())
+
+        AppDriver.Later(Sub() AppDriver.Click("btnAdd"))
+        AppDriver.AnswerOpenFile(b)
+        Assert.Equal(2, AppDriver.Rows().Count)
+
+        AppDriver.UI(Sub()
+                         AppDriver.Grid.ClearSelection()
+                         AppDriver.Grid.Rows(0).Selected = True
+                     End Sub)
+        AppDriver.Click("btnDel")
+        Assert.Equal({b & "|" & Path.Combine(dir, "outB") & "/"}, AppDriver.Rows())
+
+        ' the deleted file can be queued again
+        AppDriver.Later(Sub() AppDriver.Click("btnAdd"))
+        AppDriver.AnswerOpenFile(a)
+        Assert.Equal(2, AppDriver.Rows().Count)
+
+        AppDriver.Click("btnClear")
+        Assert.Empty(AppDriver.Rows())
+        Assert.False(AppDriver.UI(Function() AppDriver.Ctl(Of Button)(AppDriver.MainForm, "btnRun").Enabled))
+    End Sub
+
+    ' ---- run: one row's output folder changed in the grid, the other kept; the model runs on both
+    <Fact>
+    Public Sub RunModels()
+        Dim dir As String = NewFolder()
+        Dim inpA As String = WriteInput(dir, "a.inp", Path.Combine(dir, "outA") & "/")
+        Dim inpB As String = WriteInput(dir, "b.inp", Path.Combine(dir, "outB") & "/")
+        Dim inpBText As String = File.ReadAllText(inpB)
+        Directory.CreateDirectory(Path.Combine(dir, "chosen"))
+        AppDriver.Run(NameOf(RunScript), dir)
+
+        ' row 1: the chosen folder was written into its input file, and the outputs are there
+        Assert.Contains(Path.Combine(dir, "chosen") & "   " & Path.Combine(dir, "met") & "/", File.ReadAllLines(inpA))
+        Dim rows As String() = File.ReadAllLines(Path.Combine(dir, "chosen", "101.out")).Where(Function(l) l.StartsWith("101" & vbTab)).ToArray()
+        Assert.Equal(10, rows.Length)
+        Assert.Equal({"101", "2005", "1", "10"}, rows(9).Split(CChar(vbTab)).Take(4))
+        Assert.False(File.Exists(Path.Combine(dir, "outA", "101.out")))
+        ' row 2: folder kept, input file unchanged, outputs in its folder
+        Assert.Equal(inpBText, File.ReadAllText(inpB))
+        Assert.True(File.Exists(Path.Combine(dir, "outB", "101.out")))
+        Directory.Delete(dir, True)
+    End Sub
+
+    Public Shared Sub RunScript()
+        Dim dir As String = AppDriver.Data(0)
+        For Each inp As String In {"a.inp", "b.inp"}
+            AppDriver.Later(Sub() AppDriver.Click("btnAdd"))
+            AppDriver.AnswerOpenFile(Path.Combine(dir, inp))
+        Next
+        AppDriver.PressCell(0, 1)
+        AppDriver.AnswerFolder(Path.Combine(dir, "chosen"))
+        Assert.Equal(Path.Combine(dir, "chosen"), AppDriver.Rows()(0).Split("|"c)(1))
+
+        AppDriver.Click("btnRun")
+        For Each f As String In {Path.Combine(dir, "chosen", "101.out"), Path.Combine(dir, "outB", "101.out")}
+            AppDriver.WaitFor(Function() If(File.Exists(f), f, Nothing), f, False)
+        Next
+        AppDriver.WaitForEngines(dir)
+    End Sub
+End Class
