@@ -33,8 +33,7 @@ Public Class clsDB
         wrlog = _wrlog
         WriteLog("Initilizing DB class ...")
         If OpenDatabase() Then
-            fMain.isUploadDB = True
-            ProcessDatabase()
+            fMain.isUploadDB = ProcessDatabase()
             CloseDatabase()
         Else
             fMain.isUploadDB = False
@@ -138,8 +137,9 @@ Public Class clsDB
             '=================================================================================
             ' Run a LSPC routine to initialize the TMDL and Weather Multipler tables
             '=================================================================================
-            If uploadedSuccessfully Then
-                InitializeTMDLTables()
+            If Not uploadedSuccessfully OrElse Not InitializeTMDLTables() Then
+                Return False
+            Else
 
                 Dim msg As String = "Uploaded Tables To " & vbCrLf & vbCrLf & ProjectDatabase.ToString
                 MessageBox.Show(msg, "", MessageBoxButtons.OK, MessageBoxIcon.Information)

@@ -82,6 +82,7 @@ Public Class frmModel
     Private Sub SubsetDatabase()
         'Subset the database
         If clsDB.UpdateNewDatabase(lstNewBasins) = True Then
+            MessageBox.Show("Created submodel " & LSPCnewDB.ToString, "", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Information)
             Me.Close()
             Me.Dispose()
         Else
@@ -129,7 +130,6 @@ Public Class frmModel
 
         Dim btn As Button = CType(sender, Button)
         Dim OpenFileDialog1 As OpenFileDialog
-        Dim lspcDB As String = String.Empty
         Dim tmpDB As String = String.Empty
 
         OpenFileDialog1 = New OpenFileDialog()
@@ -258,7 +258,6 @@ Public Class frmModel
     Private Sub btnSave_Click(sender As Object, e As EventArgs) Handles btnSave.Click
         'Update submodel database
         SubsetDatabase()
-        MessageBox.Show("Created submodel " & LSPCnewDB.ToString, "", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Information)
     End Sub
 
     Private Sub dgvBasins_Click(sender As Object, e As EventArgs) Handles dgvBasins.Click
