@@ -59,6 +59,7 @@ Public Class clsLOADEST
             ' The output file is expected as <ModelVar>.ind in loadestDir. If it is absent,
             ' ReadLOADESTOutput returns False.
             OutFile = loadestDir & "\" & ModelVar & ".ind"
+            If IO.File.Exists(OutFile) Then IO.File.Delete(OutFile)
 
             'WRITES CONTROL.INP FILE
             Dim swCtrFile As IO.StreamWriter = New IO.StreamWriter(ctrFile)
@@ -120,13 +121,14 @@ Public Class clsLOADEST
             Dim fval As Double = 0.0
             Dim wqval As Double = 0.0
             For Each dr As DataRow In LSPCTable.Rows
-                If Not String.IsNullOrEmpty(dr(ModelVar).ToString) Then
+                ' The observed column sits just before its model column (CreateWQMapping).
+                If Not String.IsNullOrEmpty(dr(LSPCTable.Columns.IndexOf(ModelVar) - 1).ToString) Then
                     thisdate = dr("Date")
                     yr = thisdate.Year.ToString("0000")
                     mn = thisdate.Month.ToString("00")
                     dy = thisdate.Day.ToString("00")
                     fval = dr("USGSFlow")
-                    wqval = dr(ModelVar)
+                    wqval = dr(LSPCTable.Columns.IndexOf(ModelVar) - 1)
                     swCalib.WriteLine(yr & mn & dy & Chr(9) & "1200" & Chr(9) & fval.ToString & Chr(9) & wqval.ToString)
                 End If
             Next
@@ -228,12 +230,11 @@ Public Class clsLOADEST
         batwriter.Close()
         batwriter.Dispose()
 
-        ' Run the BAT file
+        ' Run the program the BAT file names (a .bat runs only on Windows)
         Dim thisProcess As Process = New Process()
         thisProcess.StartInfo.WorkingDirectory = loadestDir
-        thisProcess.StartInfo.FileName = batchFile
-        ' Shell execute runs the .bat file directly and lets WindowStyle and ErrorDialog take
-        ' effect.
+        thisProcess.StartInfo.FileName = loadestExe
+        ' Shell execute lets WindowStyle and ErrorDialog take effect.
         thisProcess.StartInfo.UseShellExecute = True
         thisProcess.StartInfo.CreateNoWindow = False
         thisProcess.StartInfo.ErrorDialog = True

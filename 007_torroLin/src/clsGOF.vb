@@ -92,7 +92,7 @@ Public Class clsGOF
             End If
         Next
         rho = GoodnessOfFit.R(lSim, lObs)
-        alpha = GoodnessOfFit.R(lSim, lErr)
+        alpha = GoodnessOfFit.R(lObs, lErr)
         mu_obs = Statistics.Mean(lObs)
         mu_sim = Statistics.Mean(lSim)
         mu_err = Statistics.RootMeanSquare(lErr)
@@ -158,7 +158,7 @@ Public Class clsGOF
             End If
         Next
         rho = GoodnessOfFit.R(lSim, lObs)
-        alpha = GoodnessOfFit.R(lSim, lErr)
+        alpha = GoodnessOfFit.R(lObs, lErr)
         mu_obs = Statistics.Mean(lObs)
         mu_sim = Statistics.Mean(lSim)
         mu_err = Statistics.RootMeanSquare(lErr)
@@ -227,7 +227,7 @@ Public Class clsGOF
             End If
         Next
         rho = GoodnessOfFit.R(lSim, lObs)
-        alpha = GoodnessOfFit.R(lSim, lErr)
+        alpha = GoodnessOfFit.R(lObs, lErr)
         mu_obs = Statistics.Mean(lObs)
         mu_sim = Statistics.Mean(lSim)
         mu_err = Statistics.RootMeanSquare(lErr)

@@ -46,9 +46,9 @@ Public Class clsRStatsTest
         Try
 
 
-            AppFolder = Path.GetDirectoryName(System.Reflection.Assembly.GetEntryAssembly().Location) & "\Plugins\LSPC\tsproc"
-            RScript = AppFolder & "\rstatstest.R"
-            ROutFile = AppFolder & "\rstatstest.txt"
+            AppFolder = Path.Combine(Path.GetDirectoryName(System.Reflection.Assembly.GetEntryAssembly().Location), "Plugins", "LSPC", "tsproc")
+            RScript = Path.Combine(AppFolder, "rstatstest.R")
+            ROutFile = Path.Combine(AppFolder, "rstatstest.txt")
 
             Dim swout As New IO.StreamWriter(RScript)
 

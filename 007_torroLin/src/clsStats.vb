@@ -38,11 +38,12 @@ Public Class clsStats
         Dim qdate As Date
         Dim cnt As Integer = 0
         Dim cntyrlspc As Integer = 0
+        Dim cntyrobs As Integer = 0
         Dim cnt_tot As Integer = 0
-        ' The earliest simulated date seeds the year being accumulated, since SortedDictionary
-        ' keeps keys in date order.
+        ' The first year of the analysis window seeds the year being accumulated; only dates in
+        ' the window are summed, in date order.
         qdate = dictLSPCQ.First.Key
-        currentyear = qdate.Year 'the first lspc entry may not be on day=0100
+        currentyear = BegDate.Year 'the first lspc entry may not be on day=0100
         Debug.WriteLine("begdate in class stats =" & BegDate.ToString)
         Debug.WriteLine("enddate in class stats =" & EndDate.ToString)
 
@@ -59,18 +60,19 @@ Public Class clsStats
                     annsimtotal = annsimtotal + Convert.ToDouble(arow.Value)
                     annobstotal = annobstotal + Convert.ToDouble(usgsflow)
                     cntyrlspc = cntyrlspc + 1
+                    If usgsflow IsNot Nothing Then cntyrobs = cntyrobs + 1
                 Else
                     ' A year change closes the previous year as a mean of daily values, e.g. 365
-                    ' days summing 3650 gives "10". The observed mean uses the simulated day
-                    ' count.
+                    ' days summing 3650 gives "10". The observed mean counts the observed days.
                     dictAnnSimQ.Add(currentyear, (annsimtotal / cntyrlspc).ToString)
-                    dictAnnObsQ.Add(currentyear, (annobstotal / cntyrlspc).ToString)
+                    dictAnnObsQ.Add(currentyear, (annobstotal / cntyrobs).ToString)
 
                     ' The first day of the new year seeds its totals, hence a count of 1.
                     annsimtotal = Convert.ToDouble(arow.Value)
                     annobstotal = Convert.ToDouble(usgsflow)
                     currentyear = qdate.Year
                     cntyrlspc = 1
+                    cntyrobs = If(usgsflow Is Nothing, 0, 1)
                 End If
 
                 'now add to total
@@ -82,7 +84,7 @@ Public Class clsStats
         Next
         'add last year
         dictAnnSimQ.Add(currentyear, (annsimtotal / cntyrlspc).ToString)
-        dictAnnObsQ.Add(currentyear, (annobstotal / cntyrlspc).ToString)
+        dictAnnObsQ.Add(currentyear, (annobstotal / cntyrobs).ToString)
 
         Dim meanlspc As Double
         Dim meanobs As Double

@@ -103,10 +103,9 @@ Public Class clsTSPROC
                 Dim d As Date = CDate(keyValuePair.Key.ToShortDateString)
                 If d >= begDate Then
                     If d <= endDate Then
-                        ' Only the first two space-separated pieces of the current-culture text
-                        ' are kept, so an AM/PM marker is dropped. The date piece must be in the
-                        ' month/day/year order the .dat file declares.
-                        Dim datestr() = keyValuePair.Key.ToString.Split(" "c)
+                        ' Each daily value is stamped at noon of its day, the date in the
+                        ' month/day/year order the .dat file declares, whatever the culture.
+                        Dim datestr() = keyValuePair.Key.Date.AddHours(12).ToString("MM/dd/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture).Split(" "c)
                         ' WriteLine adds a line ending after this vbLf, so each record is followed
                         ' by an empty line.
                         Dim flowstr As String = gage & vbTab & datestr(0) & vbTab & datestr(1) & vbTab & keyValuePair.Value.ToString & vbLf
@@ -163,7 +162,7 @@ Public Class clsTSPROC
         sw.WriteLine("  DATE_1 " & sd)
         sw.WriteLine("  TIME_1 0:00:00")
         sw.WriteLine("  DATE_2 " & ed)
-        sw.WriteLine("  TIME_2 00:00:00")
+        sw.WriteLine("  TIME_2 12:00:00")
         sw.WriteLine("END GET_SERIES_SSF")
         sw.WriteLine("START HYDROLOGIC_INDICES")
         sw.WriteLine("  CONTEXT ALL")
@@ -386,21 +385,24 @@ Public Class clsTSPROC
     Private Sub RunProcess()
 
         Dim sw As New StreamWriter(batchFile)
-        ' Console output is discarded, so tsproc errors show only as missing output files or files
+        ' Console output is not shown, so tsproc errors show only as missing output files or files
         ' left from an earlier run.
         sw.WriteLine(tsprocExe & " < " & inFile & " > nul")
         sw.Close()
         sw.Dispose()
 
         Dim tsprocProcess As New Process()
-        tsprocProcess.StartInfo.FileName = batchFile
-        ' With shell execute on, CreateNoWindow has no effect and the window opens minimized.
-        ' ErrorDialog shows a dialog if the batch cannot start.
-        tsprocProcess.StartInfo.UseShellExecute = True
+        ' tsproc is started itself with tsproc.in on its standard input, as the batch file runs it (only
+        ' the Windows shell can run a .bat).
+        tsprocProcess.StartInfo.FileName = tsprocExe
+        tsprocProcess.StartInfo.UseShellExecute = False
+        tsprocProcess.StartInfo.RedirectStandardInput = True
         tsprocProcess.StartInfo.CreateNoWindow = True
         tsprocProcess.StartInfo.ErrorDialog = True
         tsprocProcess.StartInfo.WindowStyle = ProcessWindowStyle.Minimized
         tsprocProcess.Start() 'start up the command line process to run the file
+        tsprocProcess.StandardInput.Write(File.ReadAllText(inFile))
+        tsprocProcess.StandardInput.Close()
         ' Blocks the calling thread with no timeout until tsproc ends, so the files read next are
         ' complete.
         tsprocProcess.WaitForExit()

@@ -99,11 +99,11 @@ Public Class clsUSGSSeries
         Try
 
 
-            Dim AppFolder As String = Path.GetDirectoryName(System.Reflection.Assembly.GetEntryAssembly().Location) & "\Plugins\LSPC\tsproc"
-            RScript = AppFolder & "\nwis.R"
+            Dim AppFolder As String = Path.Combine(Path.GetDirectoryName(System.Reflection.Assembly.GetEntryAssembly().Location), "Plugins", "LSPC", "tsproc")
+            RScript = Path.Combine(AppFolder, "nwis.R")
             ' The output file is named after the gage and is overwritten on every query for
             ' that gage.
-            ROutFile = AppFolder & "\" & gage & ".txt"
+            ROutFile = Path.Combine(AppFolder, gage & ".txt")
 
             Dim swout As New IO.StreamWriter(RScript)
             swout.WriteLine("library(dataRetrieval)")

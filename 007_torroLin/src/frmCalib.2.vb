@@ -348,7 +348,7 @@ Partial Public Class frmCalib
             Return True
         End If
     End Function
-    Private Sub begDateLSPC_ValueChanged(sender As Object, e As EventArgs)
+    Private Sub begDateLSPC_ValueChanged(sender As Object, e As EventArgs) Handles begDateLSPC.ValueChanged
         LSPCBegDate = CDate(begDateLSPC.Value)
         ' The USGS comparison window follows the LSPC window, so observed and simulated series
         ' cover the same dates.
@@ -356,20 +356,20 @@ Partial Public Class frmCalib
         If CheckControls() Then mnuGenerate.Enabled = True Else mnuGenerate.Enabled = False
     End Sub
 
-    Private Sub endDateLSPC_ValueChanged(sender As Object, e As EventArgs)
+    Private Sub endDateLSPC_ValueChanged(sender As Object, e As EventArgs) Handles endDateLSPC.ValueChanged
         LSPCEndDate = CDate(endDateLSPC.Value)
         ' Setting the end date also sets USGSEndDate, so the two end dates always match after this
         ' handler runs.
         USGSEndDate = LSPCEndDate
         If CheckControls() Then mnuGenerate.Enabled = True Else mnuGenerate.Enabled = False
     End Sub
-    Private Sub txtGage_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub txtGage_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtGage.TextChanged
         Try
             ' USGSGage changes only when the text parses as a nonzero integer, so "0" keeps the
             ' previous gage. The text itself is stored, not the parsed number, so leading zeros
             ' survive (e.g. "0123" stays "0123", not 123). Non-numeric text resets the box, which
             ' raises TextChanged again with the reset value.
-            If Convert.ToInt32(txtGage.Text) <> 0 Then USGSGage = txtGage.Text
+            If Convert.ToInt64(txtGage.Text) <> 0 Then USGSGage = txtGage.Text
         Catch ex As Exception
             txtGage.Text = "02329600"
         End Try

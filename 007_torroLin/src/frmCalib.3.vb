@@ -79,6 +79,7 @@ Partial Public Class frmCalib
                 AreaCalibBasin = GageArea / AreaRatio
                 UsgsData = Nothing
             Case 3
+                USGSGage = Path.GetFileNameWithoutExtension(USGSDataFile)
                 Dim UsgsData As New clsUSGSSeries(USGSDataFile, AreaRatio, Me)
                 USGSdlyQ(0) = UsgsData.DailyQ
                 GageArea = UsgsData.AreaGage
@@ -217,17 +218,13 @@ Partial Public Class frmCalib
                 Dim pListSim As New List(Of Double)
                 Dim pListTime As New List(Of Double)
                 For Each row As DataRow In tblSeries.Rows
+                    ' A day with no observed flow is left out of all three lists, so ObsDly stays
+                    ' index-aligned with SimDly and TimeDly.
+                    If String.IsNullOrEmpty(row.Item("USGS Flow").ToString) Then Continue For
                     pListSim.Add(Convert.ToDouble(row.Item("LSPC Flow")))
                     SimDly.Add(Convert.ToDouble(row.Item("LSPC Flow")))
-                    ' A day with no observed flow counts as 0.0, so ObsDly stays index-aligned
-                    ' with SimDly and TimeDly.
-                    If String.IsNullOrEmpty(row.Item("USGS Flow").ToString) Then
-                        pListObs.Add(0.0)
-                        ObsDly.Add(0.0)
-                    Else
-                        pListObs.Add(Convert.ToDouble(row.Item("USGS Flow")))
-                        ObsDly.Add(Convert.ToDouble(row.Item("USGS Flow")))
-                    End If
+                    pListObs.Add(Convert.ToDouble(row.Item("USGS Flow")))
+                    ObsDly.Add(Convert.ToDouble(row.Item("USGS Flow")))
                     Dim pDate As Date = CDate(row.Item("Date"))
                     ' The plots take dates as OLE Automation day numbers.
                     pListTime.Add(Convert.ToDouble(pDate.ToOADate))

@@ -189,7 +189,7 @@ Partial Public Class frmCalib
     ''' number, becomes 0.95. The text is rewritten from Alpha, so the box shows the parsed form of
     ''' the number.
     ''' </summary>
-    Private Sub txtAlpha_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
+    Private Sub txtAlpha_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles txtAlpha.Validating
         If Not IsNumeric(txtAlpha.Text) Then
             txtAlpha.Text = "0.95"
             Alpha = Convert.ToDouble(txtAlpha.Text)
@@ -409,7 +409,7 @@ Partial Public Class frmCalib
     ''' <summary>
     ''' IDCalib becomes part of the report file name built in CreateReport.
     ''' </summary>
-    Private Sub txtRun_TextChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub txtRun_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles txtRun.TextChanged
         IDCalib = txtRun.Text
 
     End Sub
@@ -420,7 +420,7 @@ Partial Public Class frmCalib
         End If
     End Sub
 
-    Private Sub btnInput_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub btnInput_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnInput.Click
         Dim button1 As Button = CType(sender, Button)
         Dim txtbox1 As TextBox = txtInput
 
@@ -498,7 +498,7 @@ Partial Public Class frmCalib
         Call UpdateLabel("Ready ...")
     End Sub
 
-    Private Sub cboBasins_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub cboBasins_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles cboBasins.SelectedIndexChanged
         'set current outfile for selected basin/subbasin
         SelectedBasin = cboBasins.SelectedItem
         LSPCOutFile = OutputDir & SelectedBasin & ".out"
@@ -517,7 +517,7 @@ Partial Public Class frmCalib
         lblAirFile.Text = MetDir & strAirFile
     End Sub
 
-    Private Sub btnImportNWIS_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub btnImportNWIS_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnImportNWIS.Click
         'selected USGS Gage data File
         Dim button1 As Button = CType(sender, Button)
 
@@ -552,7 +552,7 @@ Partial Public Class frmCalib
     ''' re-entry ends after one pass. Unlike the Validating handler, this one accepts exactly 1;
     ''' that value is only reset to 0.95 when the box is validated.
     ''' </summary>
-    Private Sub txtAlpha_TextChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub txtAlpha_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles txtAlpha.TextChanged
         If IsNumeric(txtAlpha.Text) Then
             If Convert.ToDouble(txtAlpha.Text) > 1 Then
                 txtAlpha.Text = "0.95"

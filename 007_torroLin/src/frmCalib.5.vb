@@ -90,7 +90,7 @@ Partial Public Class frmCalib
 
     End Sub
 
-    Private Sub txtInput_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub txtInput_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtInput.TextChanged
 
         ' Clearing the box re-raises TextChanged with empty text, and this test stops that second
         ' call.
@@ -161,7 +161,7 @@ Partial Public Class frmCalib
 
     End Sub
 
-    Private Sub cboProbType_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cboProbType_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cboProbType.SelectedIndexChanged
 
         Select Case cboProbType.SelectedIndex
             ' Same layout switch for the probability panels and their labels.
@@ -179,7 +179,7 @@ Partial Public Class frmCalib
 
     End Sub
 
-    Private Sub optWDM_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub optWDM_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles optWDM.CheckedChanged
 
         If optWDM.Checked Then
             cboGage.Enabled = True
@@ -202,7 +202,7 @@ Partial Public Class frmCalib
 
     End Sub
 
-    Private Sub optNWIS_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub optNWIS_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles optNWIS.CheckedChanged
 
         If optNWIS.Checked = True Then
             txtGage.Enabled = True
@@ -240,7 +240,7 @@ Partial Public Class frmCalib
     End Sub
 
 
-    Private Sub optNWM_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub optNWM_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles optNWM.CheckedChanged
 
         If optNWM.Checked Then
             txtComid.Enabled = True
@@ -263,7 +263,7 @@ Partial Public Class frmCalib
 
     End Sub
 
-    Private Sub optWRDB_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub optWRDB_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles optWRDB.CheckedChanged
 
         If optWRDB.Checked Then
             cboDBGage.Enabled = True
@@ -282,7 +282,7 @@ Partial Public Class frmCalib
 
     End Sub
 
-    Private Sub btnWDM_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnWDM_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnWDM.Click
 
         Dim btnClicked As System.Windows.Forms.Button = CType(sender, System.Windows.Forms.Button)
         Dim lblClicked As System.Windows.Forms.Label = lblWDMGage
@@ -323,7 +323,7 @@ Partial Public Class frmCalib
     End Sub
 
 
-    Private Sub btnSDB_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnSDB_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSDB.Click
 
         Dim btnClicked As System.Windows.Forms.Button = CType(sender, System.Windows.Forms.Button)
 
@@ -390,14 +390,14 @@ Partial Public Class frmCalib
 
     End Sub
 
-    Private Sub cboGage_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cboGage_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cboGage.SelectedIndexChanged
 
         USGSGage = CStr(cboGage.Items(cboGage.SelectedIndex))
         Debug.WriteLine("Selected Gage: USGSGage = " & USGSGage)
 
     End Sub
 
-    Private Sub cboDBGage_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cboDBGage_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cboDBGage.SelectedIndexChanged
 
         USGSGage = CStr(cboDBGage.Items(cboDBGage.SelectedIndex))
         Debug.WriteLine("Selected Gage: WRDB USGSGage = " & USGSGage)
@@ -408,7 +408,7 @@ Partial Public Class frmCalib
 
     End Sub
 
-    Private Sub chkMap_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub chkMap_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkMap.CheckedChanged
 
         Dim t As Boolean
         If chkMap.Checked = True Then
@@ -435,7 +435,7 @@ Partial Public Class frmCalib
 
             ' OutputDir is joined to the basin name with no separator added, so it must end with a
             ' path separator.
-            LSPCOutFile = OutputDir & scenbasin & ".out"
+            Dim LSPCOutFile As String = OutputDir & scenbasin & ".out"
             UpdateLabel("Reading LSPC Outputfile ... " & LSPCOutFile)
             varnam.Clear()
             Dim LSPCOut As New clsLSPCOutput(LSPCOutFile, varnam, Me)
@@ -496,11 +496,9 @@ Partial Public Class frmCalib
                 clsLusum = Nothing
 
                 'Change the dataGridview data source
-                If Not tabCtl.Contains(tabPageLUsum) Then
-                    tabCtl.TabPages.Add(tabPageLUsum)
-                    dgvLUsum.DataSource = Nothing
-                    dgvLUsum.DataSource = tblLULCSum
-                End If
+                If Not tabCtl.Contains(tabPageLUsum) Then tabCtl.TabPages.Add(tabPageLUsum)
+                dgvLUsum.DataSource = Nothing
+                dgvLUsum.DataSource = tblLULCSum
             End If
         End If
 
@@ -515,11 +513,9 @@ Partial Public Class frmCalib
                 streamOut = Nothing
 
                 'Change the dataGridview data source
-                If Not tabCtl.Contains(tabPageRCHsum) Then
-                    tabCtl.TabPages.Add(tabPageRCHsum)
-                    dgvRCHsum.DataSource = Nothing
-                    dgvRCHsum.DataSource = tblReachSum
-                End If
+                If Not tabCtl.Contains(tabPageRCHsum) Then tabCtl.TabPages.Add(tabPageRCHsum)
+                dgvRCHsum.DataSource = Nothing
+                dgvRCHsum.DataSource = tblReachSum
             End If
         End If
 
@@ -539,7 +535,7 @@ Partial Public Class frmCalib
 
     End Sub
 
-    Private Sub mnuOpen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuOpen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuOpen.Click
 
         Dim openCal As New OpenFileDialog()
 
@@ -581,13 +577,13 @@ Partial Public Class frmCalib
 
 #Region " Hydrology Default "
 
-    Private Sub chkLanduse_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub chkLanduse_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkLanduse.CheckedChanged
 
         LanduseSum = chkLanduse.Checked
 
     End Sub
 
-    Private Sub chkStream_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub chkStream_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkStream.CheckedChanged
 
         StreamSum = chkStream.Checked
 
@@ -596,7 +592,7 @@ Partial Public Class frmCalib
 
 #Region " Catchment Detail "
 
-    Private Sub txtComid_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub txtComid_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtComid.TextChanged
 
         ' USGSGage is shared by the WDM, WRDB and NWM sources; whichever control changed last
         ' decides the gage or catchment used.
@@ -604,7 +600,7 @@ Partial Public Class frmCalib
 
     End Sub
 
-    Private Sub cboTZ_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cboTZ_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cboTZ.SelectedIndexChanged
         ' Offsets are stored as text hours. An index outside 0–4 leaves tzone unchanged.
         Select Case cboTZ.SelectedIndex
             Case 0

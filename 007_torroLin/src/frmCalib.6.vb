@@ -249,7 +249,7 @@ Partial Public Class frmCalib
         b1 = ysim.ToArray()
 
         'calculate R-Squared for observed and simulated
-        Dim p As MathNet.Numerics.Tuple(Of Double, Double) = MathNet.Numerics.Fit.Line(a1, b1)
+        Dim p As System.Tuple(Of Double, Double) = MathNet.Numerics.Fit.Line(a1, b1)
         Dim intercept As Double = p.Item1
         Dim slope As Double = p.Item2
 

@@ -1,5 +1,6 @@
 Imports System.Data.OleDb
 Imports ZedGraph
+Imports Label = System.Windows.Forms.Label
 Imports atcData
 Imports atcUtility
 Imports atcWdmVb

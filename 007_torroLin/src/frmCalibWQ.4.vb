@@ -314,6 +314,7 @@ Partial Public Class frmCalibWQ
     Public Function ReadLSPCOutFile() As Boolean
         'Read LSPC output file for selected gage
         Dim outFile As String = LSPCOutFile
+        tblLSPCOut.Rows.Clear()
         Dim clsB As New clsLSPCOutput(outFile, Me, tblLSPCOut, tblMonLSPCOut, tblAnnLSPCOut)      'reading from LSPC output file
         LSPCdlyQ = clsB.DailyQ
         ' These dates replace any set from the date pickers, since the same variables are written
@@ -376,13 +377,11 @@ Partial Public Class frmCalibWQ
         For Each drow As DataRow In tblCompLoadest.Rows      'loop thru all rows
             Dim fdt As DateTime = CDate(drow.Item("Date"))
             Dim sVal As Double = 0.0
-            ' A date missing from dlyLoadest therefore shows as "0.0", not blank.
-            dlyLoadest.TryGetValue(fdt, sVal)         'this returned result always assigned the value of 0 if key was not found.
             ' modelVar is expected in "CONCn" form, the same as in CreateWQMapping, so it targets
             ' the POQUALn_LE column added there.
             varnum = modelVar.Substring(4, 1)
             modelV = "POQUAL" & varnum & "_LE"
-            drow.Item(modelV) = sVal.ToString("0.0")
+            If dlyLoadest.TryGetValue(fdt, sVal) Then drow.Item(modelV) = sVal.ToString("0.0")
             fdt = Nothing
             sVal = Nothing
         Next
@@ -507,7 +506,7 @@ Partial Public Class frmCalibWQ
 
         CheckControlValues()
     End Sub
-    Private Sub txtOutFile_TextChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub txtOutFile_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles lblOutFile.TextChanged
         CheckControlValues()
     End Sub
 
@@ -556,15 +555,16 @@ Partial Public Class frmCalibWQ
         End If
     End Function
 
-    Private Sub txtRatio_TextChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub txtRatio_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles txtRatio.TextChanged
+        If IsNumeric(txtRatio.Text) Then AreaRatio = Convert.ToDouble(txtRatio.Text)
         CheckControlValues()
     End Sub
 
-    Private Sub txtGage_MaskInputRejected(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MaskInputRejectedEventArgs)
+    Private Sub txtGage_MaskInputRejected(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MaskInputRejectedEventArgs) Handles txtGage.MaskInputRejected
         CheckControlValues()
     End Sub
 
-    Private Sub txtGage_TextChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub txtGage_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles txtGage.TextChanged
         CheckControlValues()
     End Sub
 

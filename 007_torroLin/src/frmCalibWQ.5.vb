@@ -236,10 +236,11 @@ Partial Public Class frmCalibWQ
         If e.Button = Windows.Forms.MouseButtons.Left Then
             Dim hti As DataGridView.HitTestInfo = dgvView.HitTest(e.X, e.Y)
             ' Only a left click on an observed-parameter cell opens the menu. The menu opens at
-            ' that cell's top-left corner, and dgvRow keeps the row it was opened on.
+            ' that cell's top-left corner, and dgvRow keeps the row it was opened on (set first:
+            ' under Mono the pick is handled before Show returns).
             If hti.Type = DataGridViewHitTestType.Cell And hti.ColumnIndex = 1 Then
-                cMenu.Show(dgvView, New Point(hti.ColumnX, hti.RowY))
                 dgvRow = hti.RowIndex
+                cMenu.Show(dgvView, New Point(hti.ColumnX, hti.RowY))
             End If
         End If
     End Sub
@@ -516,6 +517,7 @@ Partial Public Class frmCalibWQ
 
 
                 Dim myPane1 As GraphPane = zgvWQP1.GraphPane
+                myPane1.CurveList.Clear()
                 myPane1.Title.Text = ""
                 myPane1.YAxis.Title.Text = "Simulated"
                 myPane1.XAxis.Title.Text = "Observed"

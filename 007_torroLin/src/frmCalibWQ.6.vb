@@ -31,11 +31,12 @@ Partial Public Class frmCalibWQ
                 zgvWQP2.Show()
 
                 sPane2 = zgvWQP2.GraphPane
+                sPane2.CurveList.Clear()
 
                 sPane2.Title.Text = ""
                 sPane2.YAxis.Title.Text = sVar
                 sPane2.XAxis.Title.Text = "Probability"
-                sPane2.XAxis.Type = AxisType.Probability
+                sPane2.XAxis.Type = AxisType.Linear
 
                 sPane2.XAxis.Scale.FontSpec.Size = 15
                 sPane2.YAxis.Scale.FontSpec.Size = 15
@@ -95,7 +96,7 @@ Partial Public Class frmCalibWQ
         Try
             zgvWQPLoad.GraphPane.CurveList.Clear()
             zgvWQPLoad.GraphPane.GraphObjList.Clear()
-            zgvWQPLoad.RestoreScale(zgvWQP.GraphPane)
+            zgvWQPLoad.RestoreScale(zgvWQPLoad.GraphPane)
             zgvWQPLoad.AxisChange()
             zgvWQPLoad.Invalidate()
             zgvWQPLoad.Refresh()
@@ -173,6 +174,7 @@ Partial Public Class frmCalibWQ
                 Dim intmax = Math.Max(ointmax, simmax)
 
                 ldsPane1 = zgvWQPLoad1.GraphPane
+                ldsPane1.CurveList.Clear()
                 ldsPane1.Title.Text = ""
                 ldsPane1.YAxis.Title.Text = "Simulated Load (lbs/day)"
                 ldsPane1.XAxis.Title.Text = "Observed Load (lbs/day)"
@@ -241,12 +243,13 @@ Partial Public Class frmCalibWQ
                 zgvWQPLoad2.Show()
 
                 ldsPane2 = zgvWQPLoad2.GraphPane
+                ldsPane2.CurveList.Clear()
 
                 Dim arr = sVar.Split("_"c)
                 ldsPane2.Title.Text = ""
                 ldsPane2.YAxis.Title.Text = arr(0) & "(lbs/day)"
                 ldsPane2.XAxis.Title.Text = "Probability"
-                ldsPane2.XAxis.Type = AxisType.Probability
+                ldsPane2.XAxis.Type = AxisType.Linear
                 ' The y axis is logarithmic here, unlike the concentration probability plot.
                 ldsPane2.YAxis.Type = AxisType.Log
 

@@ -36,6 +36,7 @@ Partial Public Class frmCalibWQ
                 Dim dmin As Double = Math.Min(mn, sm)
                 Dim dmax As Double = Math.Max(mx, sx)
                 With zgvScat.GraphPane
+                    .CurveList.Clear()
                     .Title.Text = "Scatter Plot of LSPC vs USGS Loadest, " & sVarName & "(lbs/day) "
                     .YAxis.Title.Text = "LSPC, lbs/day"
                     .XAxis.Title.Text = "USGS Loadest, lbs/day"
@@ -95,6 +96,7 @@ Partial Public Class frmCalibWQ
                 zgvLDC.Show()
 
                 With zgvLDC.GraphPane
+                    .CurveList.Clear()
                     .Title.Text = ""
                     .YAxis.Title.Text = sVarName & " (" & "lbs/day" & ")"
                     .XAxis.Title.Text = "Probability"
@@ -409,6 +411,7 @@ Partial Public Class frmCalibWQ
         hb.AppendTableColumn("", , , 200, enumWidthUnits.Pixels, enumColors.Transparent, enumColors.Black)
         hb.AppendTableColumn("", , , , , enumColors.Transparent, enumColors.Black)
         AppendConcStats(hb)
+        AppendConcStatsSum(hb)
         AppendLoadStats(hb)
         Dim reportDir As String = Path.GetDirectoryName(Me.LSPCOutFile) & "\CalibReports"
         ' The report folder is created on first use so Save has a directory to write into.

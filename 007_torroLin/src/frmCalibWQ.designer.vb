@@ -752,7 +752,7 @@ Partial Class frmCalibWQ
         'endDateLSPC
         '
         Me.endDateLSPC.Anchor = CType((System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.endDateLSPC.Format = System.Windows.Forms.DateTimePickerFormat.Custom
+        Me.endDateLSPC.Format = System.Windows.Forms.DateTimePickerFormat.Short
         Me.endDateLSPC.Location = New System.Drawing.Point(407, 115)
         Me.endDateLSPC.Margin = New System.Windows.Forms.Padding(4, 4, 4, 4)
         Me.endDateLSPC.MaxDate = New Date(3000, 12, 31, 0, 0, 0, 0)
@@ -787,7 +787,7 @@ Partial Class frmCalibWQ
         'begDateLSPC
         '
         Me.begDateLSPC.Anchor = CType((System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.begDateLSPC.Format = System.Windows.Forms.DateTimePickerFormat.Custom
+        Me.begDateLSPC.Format = System.Windows.Forms.DateTimePickerFormat.Short
         Me.begDateLSPC.Location = New System.Drawing.Point(156, 115)
         Me.begDateLSPC.Margin = New System.Windows.Forms.Padding(4, 4, 4, 4)
         Me.begDateLSPC.MaxDate = New Date(3000, 12, 31, 0, 0, 0, 0)

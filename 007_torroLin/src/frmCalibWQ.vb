@@ -110,8 +110,8 @@ Partial Public Class frmCalibWQ
     Private USGSDataSource As Integer
 
     'WQ
-    Private lstObsWQVar As List(Of String)
-    Private lstStations As List(Of String)
+    Private lstObsWQVar As New List(Of String)
+    Private lstStations As New List(Of String)
     Private WQObsFile As String
     ''' <summary>
     ''' This flag starts as False, so the observed file counts as invalid until a check sets it to
@@ -121,8 +121,8 @@ Partial Public Class frmCalibWQ
     Private tblObsWQ As DataTable
     Private tblObsWQFlow As DataTable
     Private WQStation As String
-    Private dictWQMap As Dictionary(Of String, String)
-    Private dictObsSim As Dictionary(Of String, String)
+    Private dictWQMap As New Dictionary(Of String, String)
+    Private dictObsSim As New Dictionary(Of String, String)
     ''' <summary>
     ''' The values are clsLSPCWQ object references. Changing a value obtained from this dictionary
     ''' changes the stored entry as well.
@@ -142,8 +142,8 @@ Partial Public Class frmCalibWQ
     Private tblMonLSPCOut As DataTable
     Private tblAnnLSPCOut As DataTable
     Private tblCompare As DataTable
-    Private tblCompLoadest As DataTable
-    Private tblCompLoadestStats As DataTable
+    Private tblCompLoadest As New DataTable
+    Private tblCompLoadestStats As New DataTable
     Private tblStats As DataTable
     Private tblStatsConcDiff As DataTable
     Private tblCompareLoad As DataTable
@@ -158,25 +158,25 @@ Partial Public Class frmCalibWQ
     Private dgvRow As Integer
 
     Private cmbSelectWQ As DataGridViewComboBoxColumn
-    Private cMenu As ContextMenu
+    Private cMenu As New ContextMenu
     ''' <summary>
     ''' These point lists start as Nothing. A curve can be built from them only after they have been
     ''' created.
     ''' </summary>
-    Private simSeries As PointPairList
-    Private obsSeries As PointPairList
-    Private psimSeries As PointPairList
-    Private pobsSeries As PointPairList
-    Private scatSeries As PointPairList
-    Private loadestScat As PointPairList
-    Private loadestSeries As PointPairList
+    Private simSeries As New PointPairList
+    Private obsSeries As New PointPairList
+    Private psimSeries As New PointPairList
+    Private pobsSeries As New PointPairList
+    Private scatSeries As New PointPairList
+    Private loadestScat As New PointPairList
+    Private loadestSeries As New PointPairList
 
-    Private lspcsimSeries As PointPairList
-    Private ldsimSeries As PointPairList
-    Private ldobsSeries As PointPairList
-    Private ldpsimSeries As PointPairList
-    Private ldpobsSeries As PointPairList
-    Private ldscatSeries As PointPairList
+    Private lspcsimSeries As New PointPairList
+    Private ldsimSeries As New PointPairList
+    Private ldobsSeries As New PointPairList
+    Private ldpsimSeries As New PointPairList
+    Private ldpobsSeries As New PointPairList
+    Private ldscatSeries As New PointPairList
 
     ''' <summary>
     ''' These LineItem fields start as Nothing and refer to curves held by the graph panes.

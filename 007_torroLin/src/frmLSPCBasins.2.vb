@@ -18,11 +18,11 @@ Partial Public Class frmLSPCBasins
 #Region "Variables"
 
     Private pProgressStatus As New clsProgressStatus 'progress status for this plug-in
-    Private isDebug As Boolean = False
+    Friend isDebug As Boolean = False
     Private LSPCProjectOpen As Boolean = False
     Private isGISProcessDone As Boolean = False
     Private isTablesUploaded As Boolean = False
-    Private IsAirfileProcessed As Boolean = False
+    Friend IsAirfileProcessed As Boolean = False
     Private IsAirFileWritten As Boolean = False
     Private IsPCSProcessed As Boolean = False
     Private WithPointSources As Boolean = False
@@ -38,7 +38,7 @@ Partial Public Class frmLSPCBasins
     Private optionRain As String = "NCDC"
     Private LSPCExeModel As String = "LSPCModel50.exe"
     Private ProjectFolder As Object
-    Private WeatherDatabase As String
+    Friend WeatherDatabase As String
     Private isImportNLCD As Boolean = True
     Private isImportGIS As Boolean = True
     Private isProjectNew As Boolean = False 'false by default
@@ -61,7 +61,7 @@ Partial Public Class frmLSPCBasins
     'Progress Bar
     Private progressbar As GroupBox = Nothing
     Private progressbar1 As ProgressBar = Nothing
-    Private ProgressLabel As Label = Nothing
+    Private ProgressLabel As System.Windows.Forms.Label = Nothing
 
     Private GISLayerName As String = Nothing
 #End Region
@@ -194,6 +194,8 @@ Partial Public Class frmLSPCBasins
                 chkSink.CheckState = CheckState.Unchecked
                 Project.WeatherDatabase = String.Empty
                 Project.isProjectNew = True
+                PeriodFrom = dtStartDate.Value.Year
+                PeriodTo = dtEndDate.Value.Year
                 ' Output always goes to the GIS subfolder beside the project file.
                 Project.OutputFolder = System.IO.Path.Combine(CStr(ProjectFolder), "GIS")
                 Debug.WriteLine("ProjectOutputFolder=" & Project.OutputFolder)

@@ -1,0 +1,7 @@
+''' <summary>
+''' Time step of the weather files.
+''' </summary>
+Public Enum FileWeatherSampling
+    Hourly
+    Daily
+End Enum

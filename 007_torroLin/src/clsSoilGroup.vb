@@ -1,0 +1,7 @@
+''' <summary>
+''' A hydrologic soil group and its area.
+''' </summary>
+Public Class clsSoilGroup
+    Public Group As String
+    Public Area As Single
+End Class

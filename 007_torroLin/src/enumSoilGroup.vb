@@ -1,0 +1,9 @@
+''' <summary>
+''' Hydrologic soil groups.
+''' </summary>
+Public Enum enumSoilGroup
+    A
+    B
+    C
+    D
+End Enum
