@@ -167,7 +167,7 @@ Public Class clsImportWdm
             ' open the finished file.
             outFile.Close()
             outFile.Dispose()
-            ' dsn.wea's path is the only command-line argument passed to the writer.
+            ' dsn.wea's path, quoted, is the only command-line argument passed to the writer.
             RunAirFileWritter(LSPCAirPath, WeaPath)
             ' The flag is set once the process has started. Process.Start does not wait, so
             ' the weather files may still be in progress.
@@ -192,7 +192,7 @@ Public Class clsImportWdm
         Try
             p.StartInfo.FileName = aExeName
             If Not String.IsNullOrEmpty(sargs) Then
-                p.StartInfo.Arguments = sargs
+                p.StartInfo.Arguments = """" & sargs & """"
             End If
             p.Start()
         Catch ex As ApplicationException

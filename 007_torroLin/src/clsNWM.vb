@@ -21,7 +21,7 @@ Public Class clsNWM
         Debug.WriteLine("Startup Path=" & root)
 
         Try
-            cacheFolder = Path.Combine(root, "Plugins\LSPC\cache")
+            cacheFolder = Path.Combine(root, "Plugins", "LSPC", "cache")
             If Not Directory.Exists(cacheFolder) Then
                 Directory.CreateDirectory(cacheFolder)
             End If

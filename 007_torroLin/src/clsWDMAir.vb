@@ -131,7 +131,7 @@ Public Class clsWDMAir
                 ' 6+4+3+3+3+3 = 22 characters are copied as they are, then seven 14-character
                 ' values start at 22, 36, 50, 64, 78, 92 and 106. A shorter line throws, and
                 ' ProcessAirFiles records it as a failed station.
-                If i > 26 Then
+                If i > 25 Then
                     Dim airLine As New System.Text.StringBuilder
                     line = lines.ElementAt(i - 1)
                     app = line.Substring(0, 6)
@@ -190,8 +190,8 @@ Public Class clsWDMAir
             sw.WriteLine(" ")
             sw.WriteLine("GLOBAL")
             sw.WriteLine("  test run")
-            ' Only the trimmed year strings from the DSN file are written, so the simulation
-            ' period is whatever those fields hold.
+            ' Only the years of the DSN file's begin and end dates are written, so the simulation
+            ' runs from the start of the begin year to the end of the end year.
             app = "  START       " & BegYear.Trim & "              END    " & EndYear.Trim
             sw.WriteLine(app)
             sw.WriteLine("  RUN INTERP OUTPUT LEVEL    4")
@@ -396,6 +396,8 @@ Public Class clsWDMAir
 
         Dim myProcess As New Process
         myProcess.StartInfo.FileName = batchFile
+        ' Only Windows runs a batch file; elsewhere the one line it holds is started directly.
+        If Environment.OSVersion.Platform <> PlatformID.Win32NT Then myProcess.StartInfo.FileName = HSPFexe : myProcess.StartInfo.Arguments = """" & uciFile & """"
         myProcess.StartInfo.UseShellExecute = True
         myProcess.StartInfo.CreateNoWindow = True
         myProcess.StartInfo.ErrorDialog = True
@@ -470,8 +472,8 @@ Public Class clsWDMAir
 
 
     ''' <summary>
-    ''' The first line must hold, comma-separated, the WDM file, the station count, the begin year
-    ''' and the end year. The next numAir lines each hold an output file name followed by its data
+    ''' The first line must hold, comma-separated, the WDM file, the station count, the begin date
+    ''' and the end date (MM/dd/yyyy, or bare years). The next numAir lines each hold an output file name followed by its data
     ''' set numbers.
     ''' </summary>
     Private Sub ReadDSNFile(ByVal dsnFile As String)
@@ -488,8 +490,8 @@ Public Class clsWDMAir
             ' A count that is not numeric throws here. If the file has fewer station lines than
             ' the count, ReadLine returns Nothing and Split throws.
             numAir = readDSN(1)
-            BegYear = readDSN(2).ToString
-            EndYear = readDSN(3).ToString
+            BegYear = Right(readDSN(2).ToString, 4)
+            EndYear = Right(readDSN(3).ToString, 4)
             WDMFile = readDSN(0).ToString
 
             For i = 1 To numAir

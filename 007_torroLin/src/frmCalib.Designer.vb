@@ -202,6 +202,7 @@ Partial Public Class frmCalib
         lay.Controls.Add(Me.endDateLSPC, 1, 5)
         lay.Controls.Add(LayCaption("Run ID:"), 0, 6)
         Me.txtRun.Width = 200
+        Me.txtRun.Text = "BaseRun"
         lay.Controls.Add(Me.txtRun, 1, 6)
         Me.Label10.Text = "Gage:Basin area ratio:"
         Me.Label10.AutoSize = True
@@ -249,6 +250,7 @@ Partial Public Class frmCalib
         lay.Dock = DockStyle.Top
         lay.AutoSize = True
         Me.optNWIS.Text = "USGS NWIS gage:"
+        Me.txtGage.Text = "02329600"
         Me.optWDM.Text = "WDM file:"
         Me.btnWDM.Text = "Open..."
         Me.optWRDB.Text = "WRDB database:"

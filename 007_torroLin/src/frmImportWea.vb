@@ -225,18 +225,18 @@ Public Class frmImportWea
                     table.Columns.Add(lstSta(s), GetType(String))
                     Debug.WriteLine("col sta=" & lstSta(s))
                 Next
-                Dim items() As String
+                ' The line that ended the header is the first data row.
+                Dim items() As String = words
                 Dim row As DataRow
                 Do
-                    items = metFile.ReadLine.Split(vbTab)
+                    If table.Rows.Count > 0 Then items = metFile.ReadLine.Split(vbTab)
                     row = table.NewRow
                     row("DateTime") = items(0)
                     For s = 0 To lstSta.Count - 1
-                        ' Columns are matched by position, not by name: table column lstSta(s)
-                        ' takes the value of the s-th station in the LOCATION header. lstSta must
-                        ' have no more entries than that header, or the index lookup throws and
-                        ' the Catch below reports it.
-                        Dim index As Integer = lstStaIndex(s)
+                        ' Table column lstSta(s) takes the value of that station's column in the
+                        ' LOCATION header. A station missing from the header makes the index lookup
+                        ' throw, and the Catch below reports it.
+                        Dim index As Integer = lstStaIndex(Stations.IndexOf(lstSta(s)))
                         row(s + 1) = items(index + 1) 'to account for the header column
                     Next
                     table.Rows.Add(row)
@@ -281,9 +281,9 @@ Public Class frmImportWea
         For Each airfile As String In lstAirFiles
             Debug.WriteLine("airfile = " & airfile)
             ' Air file names carry their station ids as parts split on "_" and ".": part 0 is
-            ' rainfall, 1 potential ET, 2 temperature, and 3 is shared by solar, cloud, wind and
-            ' dew point. For "A_B_C_D.air" the PREC station is "A" and the SOLR station is "D". A
-            ' name with fewer than four parts throws here.
+            ' rainfall, 1 potential ET, 2 temperature, 3 wind, 4 solar, 5 dew point and 6 cloud.
+            ' For "P_E_T_W_S_D_C.air" the PREC station is "P" and the SOLR station is "S". A
+            ' name with fewer than seven parts throws here.
             Dim _name As String() = airfile.Split(nam, StringSplitOptions.RemoveEmptyEntries)
 
             Select Case SelectedVar
@@ -294,13 +294,13 @@ Public Class frmImportWea
                 Case enumMetVar.PEVT
                     _LstSta.Add(_name(1))
                 Case enumMetVar.SOLR
-                    _LstSta.Add(_name(3))
+                    _LstSta.Add(_name(4))
                 Case enumMetVar.CLOU
-                    _LstSta.Add(_name(3))
+                    _LstSta.Add(_name(6))
                 Case enumMetVar.WIND
                     _LstSta.Add(_name(3))
                 Case enumMetVar.DEWP
-                    _LstSta.Add(_name(3))
+                    _LstSta.Add(_name(5))
             End Select
         Next
         Dim templst As New List(Of String)
@@ -365,10 +365,10 @@ Public Class frmImportWea
         Dim precname As String = _name(0)
         Dim evtname As String = _name(1)
         Dim atemname As String = _name(2)
-        Dim solrname As String = _name(3)
+        Dim solrname As String = _name(4)
         Dim winname As String = _name(3)
-        Dim cloname As String = _name(3)
-        Dim dewname As String = _name(3)
+        Dim cloname As String = _name(6)
+        Dim dewname As String = _name(5)
 
         ' first make rows from prec file row
         Dim precRows() As DataRow
@@ -510,8 +510,8 @@ Public Class frmImportWea
                 _line = _line + vbTab + row("PREC")
                 _line = _line + vbTab + row("PEVT")
                 _line = _line + vbTab + row("ATEM")
-                _line = _line + vbTab + row("SOLR")
                 _line = _line + vbTab + row("WIND")
+                _line = _line + vbTab + row("SOLR")
                 _line = _line + vbTab + row("DEWP")
                 _line = _line + vbTab + row("CLOU")
 

@@ -223,6 +223,7 @@ Partial Public Class frmLSPCBasins
     End Sub
 
     Private Sub mnuWQParam_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuWQParam.Click
+        SetWCSWQTabs()
         dgvWQParam.DataSource = LSPCDataSet.Tables.Item(16)
         dgvSelParm.DataSource = LSPCDataSet.Tables.Item(17)
         dgvOtherParam.DataSource = LSPCDataSet.Tables.Item(20)

@@ -253,6 +253,7 @@ Partial Public Class frmLSPCBasins
 
                 txtWeaDB.Text = Project.WeatherDatabase
                 WeatherDatabase = Project.WeatherDatabase
+                WeatherFolder = Project.WeatherFolder
                 txtImportGIS.Text = Project.GISFile
                 ImportedGISFile = Project.GISFile
 

@@ -639,12 +639,12 @@ ExitNested:
                     Case "AREAACRES" : newRow("Area(ac)") = CSng(curFieldVal)
                     Case "MEANELEV" : newRow("Elev(m)") = CSng(curFieldVal)
                     Case "SLO1"
-                        ' The Slope conversion depends on isBasinTaudemDelineated, so this needs
-                        ' to run after CalculateSubbasinParameters has set the flag.
+                        ' SLO1 holds the slope as a fraction on both paths of
+                        ' CalculateSubbasinParameters.
                         If isBasinTaudemDelineated Then
                             newRow("Slope") = CSng(curFieldVal)
                         Else
-                            newRow("Slope") = CSng(curFieldVal) / 100
+                            newRow("Slope") = CSng(curFieldVal)
                         End If
                     Case Else
                 End Select

@@ -260,12 +260,12 @@ Partial Public Class frmLSPCBasins
             For LSPCSubbasinID As Integer = 0 To NumFeatures(lSubbasinLayerIndex) - 1
                 lElevFieldIndex = FieldIndex(lSubbasinLayerIndex, "MEANELEV")
                 lSlope1FieldIndex = FieldIndex(lSubbasinLayerIndex, "SLO1")
-                lAvgElev = FieldValue(lSubbasinLayerIndex, LSPCSubbasinID, lElevFieldIndex)
+                lAvgElev = FieldValue(lSubbasinLayerIndex, LSPCSubbasinID, lElevFieldIndex) * 3.28
                 lSlope = FieldValue(lSubbasinLayerIndex, LSPCSubbasinID, lSlope1FieldIndex)
 
                 For lLandProgramID As Integer = 0 To numModelLanduse - 1
-                    ' The slope comes from SLO1 and 300.0 is fixed for every row. MEANELEV fills
-                    ' both elevation columns.
+                    ' The slope comes from SLO1 and 300.0 is fixed for every row. MEANELEV (m), in
+                    ' feet, fills both elevation columns.
                     aDataTable.Rows.Add(lstSUBBASINS(LSPCSubbasinID), lstDELUID(lLandProgramID), lSlope, _
                         300.0, lAvgElev, lAvgElev)
                 Next
@@ -334,7 +334,7 @@ Partial Public Class frmLSPCBasins
             If lDEMFileName.IndexOf("\ned\") > -1 Or lDEMFileName.IndexOf("\elev_cm") > -1 Then
                 cboUnits.SelectedIndex = 2
             Else
-                cboUnits.SelectedIndex = 2
+                cboUnits.SelectedIndex = 1
             End If
         End If
     End Sub
@@ -455,8 +455,8 @@ Partial Public Class frmLSPCBasins
 
         'fill the basin physical table
         Dim lPhyDataTable As DataTable = LSPCDataSet.Tables(5)
-        ' SubbasinLayer holds the file name set above, so the lookup is by file name.
-        lSubbasinLayerIndx = LayerIndex(SubbasinLayer)
+        ' The copied layer, as above: selecting the table tab has set SubbasinLayer to the chosen layer.
+        lSubbasinLayerIndx = LayerIndex(lSubbasinLayerName)
         lReachLayerIndx = LayerIndex(Project.StreamLayer)
         FillWatershedPhysical(lPhyDataTable, lSubbasinLayerIndx, lReachLayerIndx)
         lPhyDataTable = Nothing

@@ -104,8 +104,8 @@ Partial Public Class frmLSPCBasins
 
         ' The outputs have fixed names, so each run replaces the previous copies in the output
         ' folder. The files are copied as they are, together with the source .prj.
-        strSpFile = Me.Project.OutputFolder & "\LSPCSubbasin.shp"
-        strSpFile2 = Me.Project.OutputFolder & "\LSPCReaches.shp"
+        strSpFile = Me.Project.OutputFolder & "\LSPCsubbasin.shp"
+        strSpFile2 = Me.Project.OutputFolder & "\LSPCreaches.shp"
         Debug.Print("project folder..." & Project.OutputFolder)
 
 
@@ -130,8 +130,6 @@ Partial Public Class frmLSPCBasins
         If File.Exists(strSpFile) Then File.Delete(strSpFile)
         File.Copy(subbasinFileName, strSpFile)
 
-        ' The sidecars use "LSPCsubbasin" while the .shp uses "LSPCSubbasin". Windows paths ignore
-        ' case, so they still form one shapefile.
         strSpFile = Me.Project.OutputFolder & "\LSPCsubbasin.dbf"
         If File.Exists(strSpFile) Then File.Delete(strSpFile)
         File.Copy(rootFileName & ".dbf", strSpFile)
@@ -368,7 +366,7 @@ Partial Public Class frmLSPCBasins
     ''' <param name="sender"></param>
     ''' <param name="e"></param>
     ''' <remarks></remarks>
-    Private Sub btnWriteAirfiles_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnWriteAirfiles.Click
+    Private Sub btnWriteAirfiles_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnWriteAirfiles.Click, mnuWriteAirFile.Click
         Dim metDatabaseFile As String = Project.WeatherDatabase
         ' This uses the list from the latest station assignment, which is Nothing before any
         ' assignment.

@@ -125,12 +125,9 @@ Partial Public Class frmLSPCBasins
         ' caller.
         Try
             RunLSPC_DBUploader()
-            ' Application.Exit asks all forms to close and then returns, so the lines after it
-            ' still run.
-            Application.Exit()
-
-            Me.Close()
-            Me.Dispose()
+            ' The uploaded tables let the model input be written next.
+            isTablesUploaded = True
+            mnuWriteInp.Enabled = True
         Catch ex As OleDbException
             MessageBox.Show("Error uploading tables to database..." & vbCrLf & vbCrLf & ex.Message & vbCrLf & vbCrLf & ex.StackTrace)
             Exit Sub

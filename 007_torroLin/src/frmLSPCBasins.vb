@@ -46,7 +46,7 @@ Partial Public Class frmLSPCBasins
   Friend UserDatabaseName As String
   Friend BasinProjectFileName As String
   Friend NLDASDatabase As String
-  Private WeatherFolder As String
+  Friend WeatherFolder As String
   Private NLDASFolder As String
   Public MetGagesLayer As String
   Public NLDASGagesLayer As String

@@ -142,11 +142,14 @@ Partial Public Class frmModelCompare
         Me.Label6.Text = "Years:"
         Me.Label7.Text = "to"
         Me.Label8.Text = "to"
+        ' All maxima first: raising a minimum moves the value, and the year handlers then move the other picker.
+        For Each yr As NumericUpDown In New NumericUpDown() {Me.BegYr1, Me.EndYr1, Me.BegYr2, Me.EndYr2}
+            yr.Maximum = 2100
+            yr.Width = 70
+        Next
         For Each yr As NumericUpDown In New NumericUpDown() {Me.BegYr1, Me.EndYr1, Me.BegYr2, Me.EndYr2}
             yr.Minimum = 1900
-            yr.Maximum = 2100
             yr.Value = 2000
-            yr.Width = 70
         Next
         Dim flow As New FlowLayoutPanel With {.AutoSize = True, .Dock = DockStyle.Fill}
         Me.chkHydro.Text = "Hydrology"

@@ -9,6 +9,8 @@ Public Module modExecute
     ''' </summary>
     Public Function RunProcUploader(ByVal aUploaderExe As String, ByVal aSetupFile As String) As Integer
         Dim p As New Process()
+        ' With Windows separators the runtime finds the program (MONO_IOMAP) but not its .config beside it.
+        aUploaderExe = aUploaderExe.Replace("\"c, IO.Path.DirectorySeparatorChar)
         p.StartInfo.FileName = aUploaderExe
         p.StartInfo.Arguments = """" & aSetupFile & """"
         p.StartInfo.UseShellExecute = False

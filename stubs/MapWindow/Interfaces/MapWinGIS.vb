@@ -176,6 +176,18 @@ Namespace MapWinGIS
                 End Select
             End Set
         End Property
+
+        ''' <summary>The centroid of the shape (Nothing for an empty shape).</summary>
+        Public ReadOnly Property Centroid As Point
+            Get
+                Dim g As Geometry = Geometry
+                If g Is Nothing OrElse g.IsEmpty Then Return Nothing
+                Dim pt As New Point()
+                pt.x = g.Centroid.X
+                pt.y = g.Centroid.Y
+                Return pt
+            End Get
+        End Property
     End Class
 
     Friend Module modPaths
