@@ -60,13 +60,13 @@ Public Class clsAFDC
             If n > 1 Then half = tval * Statistics.StandardDeviation(obsAtP) / Math.Sqrt(n)
 
             Dim row As DataRow = mTable.NewRow
-            row.Item("Exceedance") = 1.0 - mProbability(k)
-            row.Item("USGS Mean") = obsMean
-            row.Item("LSPC Mean") = Statistics.Mean(simAtP)
+            row.Item("Exceedance") = Math.Round(1.0 - mProbability(k), 2)
+            row.Item("USGS Mean") = Math.Round(obsMean, 3)
+            row.Item("LSPC Mean") = Math.Round(Statistics.Mean(simAtP), 3)
             ' The chart's flow axis is logarithmic: a band reaching zero or below is cut at the
             ' lowest annual flow of that probability, which is still a flow that was seen.
-            row.Item("95% LC Mean") = Math.Max(obsMean - half, obsAtP.Min)
-            row.Item("95% UC Mean") = obsMean + half
+            row.Item("95% LC Mean") = Math.Round(Math.Max(obsMean - half, obsAtP.Min), 3)
+            row.Item("95% UC Mean") = Math.Round(obsMean + half, 3)
             mTable.Rows.Add(row)
         Next
     End Sub

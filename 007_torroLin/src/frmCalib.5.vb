@@ -392,6 +392,7 @@ Partial Public Class frmCalib
 
     Private Sub cboGage_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cboGage.SelectedIndexChanged
 
+        If cboGage.SelectedIndex < 0 Then Exit Sub
         USGSGage = CStr(cboGage.Items(cboGage.SelectedIndex))
         Debug.WriteLine("Selected Gage: USGSGage = " & USGSGage)
 
@@ -399,6 +400,7 @@ Partial Public Class frmCalib
 
     Private Sub cboDBGage_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cboDBGage.SelectedIndexChanged
 
+        If cboDBGage.SelectedIndex < 0 Then Exit Sub
         USGSGage = CStr(cboDBGage.Items(cboDBGage.SelectedIndex))
         Debug.WriteLine("Selected Gage: WRDB USGSGage = " & USGSGage)
 

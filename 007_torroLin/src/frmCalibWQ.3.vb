@@ -48,8 +48,12 @@ Partial Public Class frmCalibWQ
                 If Not tabWQ.Contains(tabPageLoadStat) Then
                     tabWQ.TabPages.Add(tabPageLoadStat)
                 End If
+                ' Both plot sets are built before their pages first show: under Mono a chart
+                ' that is hidden when its page first shows stays off the page when shown later.
+                GenerateWQConcentrationPlots()
+                GenerateWQLoadPlots()
                 ' The concentration tab is selected again last so that it is the page left
-                ' showing. Both plot sets are built only after both combo boxes have a selection.
+                ' showing.
                 tabWQ.SelectedTab = tabPageConcStat
                 cboWQP.SelectedIndex = 0
 
@@ -58,8 +62,6 @@ Partial Public Class frmCalibWQ
 
                 tabWQ.SelectedTab = tabPageConcStat
                 cboWQP.SelectedIndex = 0
-                GenerateWQConcentrationPlots()
-                GenerateWQLoadPlots()
 
                 'Generate Calibration Report
                 UpdateLabel("Generating Calibration Report ... ")

@@ -760,12 +760,16 @@ Partial Public Class frmLSPCBasins
         Me.txtWidA.Text = "1.29"
         Me.txtWidB.Text = "0.4"
         Me.GroupBox4.Text = "Output"
+        Me.GroupBox4.Size = New System.Drawing.Size(760, 150)
+        Me.lblOutput.Location = New System.Drawing.Point(10, 18)
+        Me.lblOutput.AutoSize = True
+        Me.GroupBox4.Controls.Add(Me.lblOutput)
         Me.TextBox1.Multiline = True
         Me.TextBox1.ScrollBars = System.Windows.Forms.ScrollBars.Vertical
-        Me.TextBox1.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.TextBox1.Location = New System.Drawing.Point(10, 40)
+        Me.TextBox1.Size = New System.Drawing.Size(720, 100)
+        Me.TextBox1.Anchor = System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right
         Me.GroupBox4.Controls.Add(Me.TextBox1)
-        Me.lblOutput.Dock = System.Windows.Forms.DockStyle.Top
-        Me.GroupBox4.Controls.Add(Me.lblOutput)
         Me.GroupBox5.Text = ""
         Me.GroupBox5.Size = New System.Drawing.Size(760, 58)
         Me.btnCancel.Location = New System.Drawing.Point(10, 20)
@@ -797,6 +801,7 @@ Partial Public Class frmLSPCBasins
         Me.SplitContainerPCS.Orientation = System.Windows.Forms.Orientation.Horizontal
         Me.SplitContainerPCS.Panel1.Controls.Add(Me.GroupBox6)
         Me.SplitContainerPCS.Panel2.Controls.Add(Me.GroupBox7)
+        Me.SplitContainerPCS.SplitterDistance = 150
         Me.GroupBox6.Text = "Point Source Layer"
         Me.GroupBox6.Dock = System.Windows.Forms.DockStyle.Fill
         Me.TableLayoutPanel13.Dock = System.Windows.Forms.DockStyle.Fill
@@ -810,7 +815,8 @@ Partial Public Class frmLSPCBasins
         Me.TableLayoutPanel13.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.AutoSize))
         Me.TableLayoutPanel13.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.AutoSize))
         Me.TableLayoutPanel13.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.AutoSize))
-        Me.TableLayoutPanel13.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.TableLayoutPanel13.Dock = System.Windows.Forms.DockStyle.Top
+        Me.TableLayoutPanel13.AutoSize = True
         Me.Label27.Anchor = System.Windows.Forms.AnchorStyles.Left
         Me.Label27.AutoSize = True
         Me.TableLayoutPanel13.Controls.Add(Me.Label27, 0, 0)
@@ -920,6 +926,7 @@ Partial Public Class frmLSPCBasins
         Me.TableLayoutPanel9.Controls.Add(Me.Label19, 3, 0)
         Me.btnWriteAirfiles.AutoSize = True
         Me.btnWriteAirfiles.Enabled = False
+        Me.mnuViewGISReports.Enabled = False
         'TabWQ
         Me.tabCtrlWQ.Dock = System.Windows.Forms.DockStyle.Fill
         Me.TabWQ.Controls.Add(Me.tabCtrlWQ)
@@ -1022,6 +1029,7 @@ Partial Public Class frmLSPCBasins
         Me.dgvDefWashOff.Dock = System.Windows.Forms.DockStyle.Fill
         Me.dgvDefWashOff.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.AutoSize
         'TabLSPCTable
+        Me.TabLSPCTable.Controls.Add(Me.SplitContainer1)
         Me.SplitContainer1.Dock = System.Windows.Forms.DockStyle.Fill
         Me.SplitContainer1.Orientation = System.Windows.Forms.Orientation.Vertical
         Me.SplitContainer1.Panel1.Controls.Add(Me.treeLSPC)

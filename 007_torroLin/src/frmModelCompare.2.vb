@@ -37,9 +37,9 @@ Partial Public Class frmModelCompare
 
         ' The water quality outputs of a subbasin's .out file (clsLSPCOutput's comparison reader)
         dictWQVars = New Dictionary(Of String, String) From {
-            {"SSEDOUT", "Sediment outflow"}, {"CONC1", "Concentration 1, mg/l"}, {"CONC2", "Concentration 2, mg/l"},
-            {"CONC3", "Concentration 3, mg/l"}, {"POQUAL1", "Load 1"}, {"POQUAL2", "Load 2"}, {"POQUAL3", "Load 3"},
-            {"DOX", "Dissolved oxygen, mg/l"}, {"TEMP", "Water temperature"}}
+            {"SSEDOUT", "Suspended solids, mg/l"}, {"CONC1", "Concentration 1, mg/l"}, {"CONC2", "Concentration 2, mg/l"},
+            {"CONC3", "Concentration 3, mg/l"}, {"POQUAL1", "Load 1, lb/d"}, {"POQUAL2", "Load 2, lb/d"}, {"POQUAL3", "Load 3, lb/d"},
+            {"DOX", "Dissolved oxygen, mg/l"}, {"TEMP", "Water temperature, deg C"}}
         lstWQVars = dictWQVars.Keys.ToList
         lstWQWilcox = New List(Of String)
         lstWQKruskal = New List(Of String)
@@ -367,7 +367,8 @@ Partial Public Class frmModelCompare
     ''' </summary>
     Private Function RTests(ByVal series1 As IDictionary(Of Date, String), ByVal series2 As IDictionary(Of Date, String)) As List(Of String)
         Dim result As New List(Of String) From {"NA", "NA"}
-        If String.IsNullOrEmpty(RPath) Then
+        ' R is asked for once: a cancelled search leaves RPath empty, and the tests are then left out.
+        If RPath Is Nothing Then
             RPath = FindFile("Please specify path to R", "RScript.exe", "", "", False, False, 1)
             isRExist = Not String.IsNullOrEmpty(RPath)
         End If

@@ -164,8 +164,10 @@ Partial Public Class frmModelCompare
         lay.RowStyles.Add(New RowStyle(SizeType.AutoSize))
         lay.Controls.Add(flow, 0, 2)
         lay.SetColumnSpan(flow, 9)
+        lay.Dock = DockStyle.Top
+        lay.AutoSize = True
         Me.pnlMain.Dock = DockStyle.Top
-        Me.pnlMain.Height = 100
+        Me.pnlMain.AutoSize = True
         Me.pnlMain.Controls.Add(lay)
 
         ' Hydrology tab: flow indices above the comparison statistics | the flow CDFs

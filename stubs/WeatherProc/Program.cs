@@ -55,11 +55,11 @@ namespace WeatherProcStandIn
             return Run(Local(string.Join(" ", args)));
         }
 
-        // atc.dll is installed in out/, above out/WeatherProc/.
+        // atc.dll is installed in out/, above out/WeatherProc/ (the folder may be named with backslashes).
         static Assembly FindInParentFolders(object sender, ResolveEventArgs e)
         {
             string file = new AssemblyName(e.Name).Name + ".dll";
-            for (var dir = new DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory); dir != null; dir = dir.Parent)
+            for (var dir = new DirectoryInfo(Path.GetDirectoryName(Local(typeof(Program).Assembly.Location))); dir != null; dir = dir.Parent)
                 if (File.Exists(Path.Combine(dir.FullName, file))) return Assembly.LoadFrom(Path.Combine(dir.FullName, file));
             return null;
         }

@@ -67,11 +67,11 @@ namespace HspfStandIn
             return Run(Local(string.Join(" ", args)));
         }
 
-        // atc.dll is installed in out/, above out/Plugins/LSPC/.
+        // atc.dll is installed in out/, above out/Plugins/LSPC/ (the folder may be named with backslashes).
         static Assembly FindInParentFolders(object sender, ResolveEventArgs e)
         {
             string file = new AssemblyName(e.Name).Name + ".dll";
-            for (var dir = new DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory); dir != null; dir = dir.Parent)
+            for (var dir = new DirectoryInfo(Path.GetDirectoryName(Local(typeof(Program).Assembly.Location))); dir != null; dir = dir.Parent)
                 if (File.Exists(Path.Combine(dir.FullName, file))) return Assembly.LoadFrom(Path.Combine(dir.FullName, file));
             return null;
         }
