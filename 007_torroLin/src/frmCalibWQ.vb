@@ -160,8 +160,7 @@ Partial Public Class frmCalibWQ
     Private cmbSelectWQ As DataGridViewComboBoxColumn
     Private cMenu As New ContextMenu
     ''' <summary>
-    ''' These point lists start as Nothing. A curve can be built from them only after they have been
-    ''' created.
+    ''' The point lists the curves are built from, created here.
     ''' </summary>
     Private simSeries As New PointPairList
     Private obsSeries As New PointPairList
