@@ -21,7 +21,7 @@ Public Class clsLSPCModel
         If IO.File.Exists(weatherDir & "\prec.txt") Then
             ' The weather folder holds text files (prec.txt, pevt.txt ...): the weather comes from them.
             Dim frmWea As New frmImportWea(weatherDir, aAirFiles, frmMain.dictStations, frmMain)
-            frmWea.ShowDialog(frmMain)
+            frmWea.Show(frmMain)
             Exit Sub
         End If
 

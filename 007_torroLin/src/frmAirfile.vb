@@ -85,6 +85,6 @@ Public Class frmAirfile
     End Sub
 
     Private Sub btnOK_Click(sender As Object, e As EventArgs) Handles btnOK.Click
-        Me.Dispose()
+        Me.Close()
     End Sub
 End Class
