@@ -473,8 +473,8 @@ Public Class clsWDMAir
 
     ''' <summary>
     ''' The first line must hold, comma-separated, the WDM file, the station count, the begin date
-    ''' and the end date (MM/dd/yyyy, or bare years). The next numAir lines each hold an output file name followed by its data
-    ''' set numbers.
+    ''' and the end date (MM/dd/yyyy, or bare years). The next numAir lines each hold an output
+    ''' file name followed by its data set numbers.
     ''' </summary>
     Private Sub ReadDSNFile(ByVal dsnFile As String)
 

@@ -217,9 +217,14 @@ Public Class CompareTests
 
     ''' <summary>LSPC > Compare Model Runs: both input files, subbasin 101 of each, hydrology (and water quality).</summary>
     Private Shared Sub OpenAndPick(data As String(), wq As Boolean)
-        Dim lspc As ToolStripMenuItem = UI(Function() CType(MainForm.MainMenuStrip.Items("mnuLSPC"), ToolStripMenuItem))
+        ' The host loads its plug-ins while its window loads: wait for the plug-in's menu
+        Dim lspc As ToolStripMenuItem = WaitFor(Function() CType(MainForm.MainMenuStrip.Items("mnuLSPC"), ToolStripMenuItem), "the plug-in's menu")
         Later(Sub() lspc.DropDownItems("mnuLSPCCompare").PerformClick())
-        Compare = WaitFor(Function() Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.GetType().Name = "frmModelCompare" AndAlso f.Visible), "the comparison form")
+        Compare = WaitFor(Function()
+                              Dim other As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.Visible AndAlso f.GetType().Name <> "frmMain" AndAlso f.GetType().Name <> "frmModelCompare")
+                              If other IsNot Nothing Then Throw New Exception("window instead of the comparison form: " & String.Join(" ", AllText(other)))
+                              Return Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.GetType().Name = "frmModelCompare" AndAlso f.Visible)
+                          End Function, "the comparison form")
         Later(Sub() Member(Of Button)("brwsModel1").PerformClick())
         AnswerOpenFile(data(0))
         Later(Sub() Member(Of Button)("brwsModel2").PerformClick())
