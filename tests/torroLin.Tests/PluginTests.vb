@@ -251,7 +251,7 @@ Public Class PluginTests
     End Sub
 
     Private Shared Sub OpenForms(data As String())
-        Dim lspc As ToolStripMenuItem = UI(Function() CType(MainForm.MainMenuStrip.Items("mnuLSPC"), ToolStripMenuItem))
+        Dim lspc As ToolStripMenuItem = WaitFor(Function() CType(MainForm.MainMenuStrip.Items("mnuLSPC"), ToolStripMenuItem), "the plug-in's menu")
         AppDomain.CurrentDomain.SetData("menu", UI(Function() lspc.DropDownItems.Cast(Of ToolStripItem).Select(Function(i) i.Name).ToArray()))
         Dim opened As New List(Of String)
         OpenProjectForm(data(0))
@@ -301,7 +301,7 @@ Public Class PluginTests
 
     ''' <summary>LSPC > Project Setup, the project file named in the file dialog; returns the project form.</summary>
     Private Shared Function OpenProjectForm(project As String) As Form
-        Dim lspc As ToolStripMenuItem = UI(Function() CType(MainForm.MainMenuStrip.Items("mnuLSPC"), ToolStripMenuItem))
+        Dim lspc As ToolStripMenuItem = WaitFor(Function() CType(MainForm.MainMenuStrip.Items("mnuLSPC"), ToolStripMenuItem), "the plug-in's menu")
         Later(Sub() lspc.DropDownItems("mnuLSPCBasins").PerformClick())
         AnswerFileDialog(project, "Save")
         Return WaitForForm("frmLSPCBasins")

@@ -308,7 +308,7 @@ Public Class SetupTests
 
     ''' <summary>LSPC > Project Setup, the project file named in the file dialog; returns the project form.</summary>
     Private Shared Function OpenProjectForm(project As String) As Form
-        Dim lspc As ToolStripMenuItem = UI(Function() CType(MainForm.MainMenuStrip.Items("mnuLSPC"), ToolStripMenuItem))
+        Dim lspc As ToolStripMenuItem = WaitFor(Function() CType(MainForm.MainMenuStrip.Items("mnuLSPC"), ToolStripMenuItem), "the plug-in's menu")
         Later(Sub() lspc.DropDownItems("mnuLSPCBasins").PerformClick())
         AnswerFileDialog(project, "Save")
         ' shown and activated (Activated gives it its project folder)

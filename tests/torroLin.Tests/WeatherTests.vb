@@ -377,7 +377,7 @@ Public Class WeatherDriver
 
     ''' <summary>LSPC > Project Setup (the project file named in the file dialog), the weather database, the GIS file and the period, Create.</summary>
     Private Shared Function CreateProject(data As String()) As Form
-        Dim lspc As ToolStripMenuItem = UI(Function() CType(MainForm.MainMenuStrip.Items("mnuLSPC"), ToolStripMenuItem))
+        Dim lspc As ToolStripMenuItem = WaitFor(Function() CType(MainForm.MainMenuStrip.Items("mnuLSPC"), ToolStripMenuItem), "the plug-in's menu")
         Later(Sub() lspc.DropDownItems("mnuLSPCBasins").PerformClick())
         AnswerFileDialog(data(0), "Save")
         Dim opening As New List(Of String)
