@@ -358,13 +358,14 @@ Public Class clsUSGSSeries
             Loop Until srRunResults.EndOfStream
 
             'now read all the daily flow data until EOF()
-            areastr = "agency_cd  site_no       Date"
+            areastr = "agency_cd site_no Date"
 
-            ' Skip at most 20 lines looking for the header of the daily table. If it is not
-            ' found, reading continues from where the search stopped.
+            ' Skip at most 20 lines looking for the header of the daily table (its words, however
+            ' R pads them to the width of the site number). If it is not found, reading continues
+            ' from where the search stopped.
             For indx As Int16 = 1 To 20
                 Dim hdrstr As String = srRunResults.ReadLine
-                If (hdrstr.ToUpper.Contains(areastr.ToUpper)) Then
+                If (String.Join(" ", hdrstr.Split(delim, StringSplitOptions.RemoveEmptyEntries)).ToUpper.Contains(areastr.ToUpper)) Then
                     hdrstr = Nothing
                     Exit For
                 End If
