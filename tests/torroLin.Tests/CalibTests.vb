@@ -212,7 +212,6 @@ Public Class CalibTests
         Return domain
     End Function
 
-    Shared MainForm As Form
 
     Private Shared Sub StartCalib()
         Dim t As New Thread(Sub()
@@ -324,17 +323,8 @@ Public Class CalibTests
         Return {root.Text}.Concat(root.Controls.Cast(Of Control).SelectMany(Function(c) AllText(c)))
     End Function
 
-    Private Shared Function UI(Of T)(f As Func(Of T)) As T
-        Return CType(MainForm.Invoke(f), T)
-    End Function
 
-    Private Shared Sub UI(a As Action)
-        MainForm.Invoke(a)
-    End Sub
 
-    Private Shared Sub Later(a As Action)
-        MainForm.BeginInvoke(a)
-    End Sub
 
     Private Shared Function WaitFor(Of T As Class)(f As Func(Of T), what As String, Optional onUI As Boolean = True) As T
         AppDomain.CurrentDomain.SetData("step", what)
@@ -351,12 +341,4 @@ Public Class CalibTests
         Loop
     End Function
 
-    Private Shared Function Ctl(Of T As Control)(root As Control, Optional name As String = Nothing, Optional text As String = Nothing) As T
-        For Each c As Control In root.Controls
-            If TypeOf c Is T AndAlso (name Is Nothing OrElse c.Name = name) AndAlso (text Is Nothing OrElse c.Text = text) Then Return CType(c, T)
-            Dim r As T = Ctl(Of T)(c, name, text)
-            If r IsNot Nothing Then Return r
-        Next
-        Return Nothing
-    End Function
 End Class

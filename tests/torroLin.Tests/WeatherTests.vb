@@ -250,7 +250,6 @@ Public Class WeatherDriver
     Implements MapWindow.Interfaces.IPlugin
 
     Const Timeout As Integer = 60000
-    Shared MainForm As Form
     Shared ReadOnly Results As New Dictionary(Of String, String)
 
     Public ReadOnly Property Name As String Implements MapWindow.Interfaces.IPlugin.Name
@@ -414,18 +413,8 @@ Public Class WeatherDriver
         WaitFor(Function() If(d.Visible, Nothing, d), "the file dialog to close")
     End Sub
 
-    Private Shared Function UI(Of T)(f As Func(Of T)) As T
-        Return CType(MainForm.Invoke(f), T)
-    End Function
 
-    Private Shared Sub UI(a As Action)
-        MainForm.Invoke(a)
-    End Sub
 
-    ''' <summary>For steps that open a modal dialog: queued on the window thread, not waited for.</summary>
-    Private Shared Sub Later(a As Action)
-        MainForm.BeginInvoke(a)
-    End Sub
 
     Private Shared Function WaitFor(Of T As Class)(f As Func(Of T), what As String, Optional onUI As Boolean = True) As T
         Dim sw As Stopwatch = Stopwatch.StartNew()
@@ -442,12 +431,4 @@ Public Class WeatherDriver
         Loop
     End Function
 
-    Private Shared Function Ctl(Of T As Control)(root As Control, Optional name As String = Nothing, Optional text As String = Nothing) As T
-        For Each c As Control In root.Controls
-            If TypeOf c Is T AndAlso (name Is Nothing OrElse c.Name = name) AndAlso (text Is Nothing OrElse c.Text = text) Then Return CType(c, T)
-            Dim r As T = Ctl(Of T)(c, name, text)
-            If r IsNot Nothing Then Return r
-        Next
-        Return Nothing
-    End Function
 End Class
