@@ -130,11 +130,10 @@ Friend Class clsRainfall
         Try
             Do
                 inline = rainreader.ReadLine
-                ' The data block starts after this header line. The two lines after it are skipped
-                ' and the record read below is the first data line. If the header never appears,
+                ' The data block starts after this header line. The line after it (a blank "1") is
+                ' skipped and the record read below is the first data line. If the header never appears,
                 ' that read returns Nothing, Split throws, and the dictionaries stay empty.
                 If inline.Contains("Date/time                      Values") Then
-                    inline = rainreader.ReadLine
                     inline = rainreader.ReadLine
                     Exit Do
                 End If

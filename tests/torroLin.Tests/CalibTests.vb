@@ -28,8 +28,8 @@ Public Class CalibTests
     Private Function MakeRun(dir As String, first As Date, last As Date) As SortedDictionary(Of Date, Double)
         Directory.CreateDirectory(Path.Combine(dir, "met"))
         Directory.CreateDirectory(Path.Combine(dir, "out"))
-        ' the records start two lines after the "Date/time ... Values" line
-        Dim air As New List(Of String) From {"1    Weather data", "1    Date/time                      Values", "1", "1"}
+        ' the records start on the second line after the "Date/time ... Values" line, as the plug-in's air file writers write them
+        Dim air As New List(Of String) From {"1    Weather data", "1    Date/time                      Values", "1   "}
         For i As Integer = 0 To (last - first).Days
             Dim d As Date = first.AddDays(i)
             Dim rain As Double = If(i Mod 5 = 0, 0.4 + (i Mod 9) * 0.15, If(i Mod 7 = 0, 0.1, 0.0))
@@ -132,6 +132,8 @@ Public Class CalibTests
         Dim series = Table(domain, "series")
         Assert.Equal(sim.Count, series.Count)
         Assert.Equal("", series.First(Function(r) r("Date") = "01/15/2005")("USGS Flow"))
+        ' the rain of the first day is its first record
+        Assert.Equal(0.4, Double.Parse(series(0)("Rainfall"), Inv), 3)
         Near(obs(New Date(2007, 6, 1)), series.First(Function(r) r("Date") = "06/01/2007")("USGS Flow"), 0.001, "observed flow on 6/1/2007")
 
         ' flow durations: each year's observed quantiles are twice the modelled ones, so are their means
@@ -216,7 +218,7 @@ Public Class CalibTests
     Private Shared Sub StartCalib()
         Dim t As New Thread(Sub()
                                 Try
-                                    MainForm = WaitFor(Function() Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.GetType().Name = "frmMain" AndAlso f.Visible), "the host window", False)
+                                    WaitHost()
                                     Calib(CType(AppDomain.CurrentDomain.GetData("data"), String()))
                                 Catch ex As Exception
                                     AppDomain.CurrentDomain.SetData("error", If(TypeOf ex Is TargetInvocationException, ex.InnerException, ex).ToString())
@@ -243,7 +245,7 @@ Public Class CalibTests
     Private Shared Sub Calib(data As String())
         Dim lspc As ToolStripMenuItem = UI(Function() CType(MainForm.MainMenuStrip.Items("mnuLSPC"), ToolStripMenuItem))
         Later(Sub() lspc.DropDownItems("mnuLSPCCalib").PerformClick())
-        AnswerOpenFile(MainForm, "/usr/bin/Rscript")
+        AnswerFileDialog("/usr/bin/Rscript")
         Dim frm As Form = WaitFor(Function() Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.GetType().Name = "frmCalib" AndAlso f.Visible), "the calibration form")
         UI(Sub()
                Member(Of TextBox)(frm, "txtInput").Text = data(1)
@@ -255,7 +257,7 @@ Public Class CalibTests
         If data(0) = "text" Then
             UI(Sub() Member(Of RadioButton)(frm, "optText").Checked = True)
             Later(Sub() Member(Of Button)(frm, "btnImportNWIS").PerformClick())
-            AnswerOpenFile(frm, data(2))
+            AnswerFileDialog(data(2))
         Else
             UI(Sub()
                    Member(Of RadioButton)(frm, "optNWIS").Checked = True
@@ -304,20 +306,6 @@ Public Class CalibTests
                     Return If(done(), MainForm, Nothing)
                 End Function, what)
     End Sub
-
-    Private Shared Sub AnswerOpenFile(owner As Form, file As String)
-        Dim d As Form = WaitFor(Function() Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) IsFileDialog(f) AndAlso f.Visible), "the file dialog")
-        UI(Sub()
-               d.Controls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = file
-               Ctl(Of Button)(d, text:="Open").PerformClick()
-           End Sub)
-        WaitFor(Function() If(d.Visible, Nothing, owner), "the file dialog to close")
-    End Sub
-
-    ''' <summary>Mono's file dialogs are forms of type CommonDialog+DialogForm.</summary>
-    Private Shared Function IsFileDialog(f As Form) As Boolean
-        Return f.GetType().FullName.Contains("CommonDialog") OrElse f.GetType().FullName.Contains("FileDialog")
-    End Function
 
     Private Shared Function AllText(root As Control) As IEnumerable(Of String)
         Return {root.Text}.Concat(root.Controls.Cast(Of Control).SelectMany(Function(c) AllText(c)))

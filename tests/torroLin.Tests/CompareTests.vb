@@ -172,7 +172,7 @@ Public Class CompareTests
                   SendGrid("dgvCompIHC", "ihc")
                   UI(Sub() Member(Of NumericUpDown)("EndYr1").Value = 2006)
                   Later(Sub() Member(Of ToolStripMenuItem)("mnuCompHyd").PerformClick())
-                  AnswerOpenFile("/usr/bin/Rscript")
+                  AnswerFileDialog("/usr/bin/Rscript")
                   WaitCompared()
                   SendGrid("dgvCompStats", "stats2")
               End Sub)
@@ -181,7 +181,7 @@ Public Class CompareTests
     Private Shared Sub Start(steps As Action(Of String()))
         Dim t As New Thread(Sub()
                                 Try
-                                    MainForm = WaitFor(Function() Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.GetType().Name = "frmMain" AndAlso f.Visible), "the host window", False)
+                                    WaitHost()
                                     steps(CType(AppDomain.CurrentDomain.GetData("data"), String()))
                                 Catch ex As Exception
                                     AppDomain.CurrentDomain.SetData("error", If(TypeOf ex Is TargetInvocationException, ex.InnerException, ex).ToString())
@@ -202,7 +202,7 @@ Public Class CompareTests
         OpenAndPick(data, True)
         ' Compare asks where R is (a file dialog) before its first test
         Later(Sub() Member(Of ToolStripMenuItem)("mnuCompHyd").PerformClick())
-        AnswerOpenFile("/usr/bin/Rscript")
+        AnswerFileDialog("/usr/bin/Rscript")
         WaitCompared()
         SendGrid("dgvCompStats", "stats")
         SendGrid("dgvCompIHC", "ihc")
@@ -225,9 +225,9 @@ Public Class CompareTests
                               Return Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.GetType().Name = "frmModelCompare" AndAlso f.Visible)
                           End Function, "the comparison form")
         Later(Sub() Member(Of Button)("brwsModel1").PerformClick())
-        AnswerOpenFile(data(0))
+        AnswerFileDialog(data(0))
         Later(Sub() Member(Of Button)("brwsModel2").PerformClick())
-        AnswerOpenFile(data(1))
+        AnswerFileDialog(data(1))
         AppDomain.CurrentDomain.SetData("years", UI(Function() {"BegYr1", "EndYr1", "BegYr2", "EndYr2"}.Select(Function(n) Member(Of NumericUpDown)(n).Value.ToString(Inv)).ToArray()))
         UI(Sub()
                Member(Of ComboBox)("cboBasin1").SelectedItem = "101"
@@ -273,33 +273,6 @@ Public Class CompareTests
                     If box IsNot Nothing Then Throw New Exception("message during " & what & ": " & String.Join(" ", AllText(box)))
                     Return If(done(), MainForm, Nothing)
                 End Function, what)
-    End Sub
-
-    ''' <summary>
-    ''' Names the file in Mono's file dialog (a CommonDialog+DialogForm) and presses Open. Mono's own note that the
-    ''' folder it last used no longer exists is answered OK; any other message is a failure.
-    ''' </summary>
-    Private Shared Sub AnswerOpenFile(file As String)
-        Dim d As Form = WaitFor(Function()
-                                    DialogNote("the file dialog")
-                                    Return Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.GetType().FullName.Contains("CommonDialog") AndAlso f.Visible)
-                                End Function, "the file dialog")
-        Later(Sub()
-                  d.Controls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = file
-                  Ctl(Of Button)(d, text:="Open").PerformClick()
-              End Sub)
-        WaitFor(Function()
-                    DialogNote("the file dialog to close")
-                    Return If(d.Visible, Nothing, d)
-                End Function, "the file dialog to close")
-    End Sub
-
-    Private Shared Sub DialogNote(what As String)
-        Dim box As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.GetType().FullName.Contains("MessageBox") AndAlso f.Visible)
-        If box Is Nothing Then Return
-        Dim text As String = String.Join(" ", AllText(box))
-        If Not text.Contains("does not exist") Then Throw New Exception("message instead of " & what & ": " & text)
-        Ctl(Of Button)(box, text:="OK").PerformClick()
     End Sub
 
     ''' <summary>The texts of a form and its controls, and (Mono's message box paints its message) its text fields.</summary>

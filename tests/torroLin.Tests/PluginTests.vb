@@ -220,10 +220,7 @@ Public Class PluginTests
     Private Shared Sub Start(steps As Action(Of String()))
         Dim t As New Thread(Sub()
                                 Try
-                                    MainForm = WaitFor(Function() Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.GetType().Name = "frmMain" AndAlso f.Visible), "the host window", False)
-                                    ' the host has loaded its plug-ins and shown its status (the last step of its start)
-                                    WaitFor(Function() If(MainForm.Controls.OfType(Of StatusStrip)().First().Items(0).Text <> "", MainForm, Nothing), "the plug-ins to load")
-                                    Thread.Sleep(500)
+                                    WaitHost()
                                     ' the user adds the layers: File > Add Layer...
                                     Dim add As ToolStripItem = UI(Function() CType(MainForm.MainMenuStrip.Items("mnuFile"), ToolStripMenuItem).DropDownItems("mnuAddLayer"))
                                     For Each layer As String In CType(AppDomain.CurrentDomain.GetData("layers"), String())
@@ -292,7 +289,6 @@ Public Class PluginTests
         ' opened again, the project form reads the project file
         UI(Sub() frm.Close())
         frm = OpenProjectForm(data(0))
-        WaitFor(Function() If(Find(Of Label)(frm, "lblProject").Text = "", Nothing, frm), "the project form to be activated")
         AppDomain.CurrentDomain.SetData("reopened", UI(Function() New String() {Find(Of Label)(frm, "lblProject").Text, Find(Of TextBox)(frm, "txtWeaDB").Text,
                                                                                Find(Of TextBox)(frm, "txtImportGIS").Text, Find(Of NumericUpDown)(frm, "numYearFrom").Value.ToString,
                                                                                Find(Of NumericUpDown)(frm, "numYearTo").Value.ToString}))
@@ -303,30 +299,11 @@ Public Class PluginTests
         Dim lspc As ToolStripMenuItem = WaitFor(Function() CType(MainForm.MainMenuStrip.Items("mnuLSPC"), ToolStripMenuItem), "the plug-in's menu")
         Later(Sub() lspc.DropDownItems("mnuLSPCBasins").PerformClick())
         AnswerFileDialog(project, "Save")
-        Return WaitForForm("frmLSPCBasins")
+        Dim frm As Form = WaitForForm("frmLSPCBasins")
+        ' Activated gives it its project folder
+        WaitActivated(frm, Function() Ctl(Of Label)(frm, "lblProject").Text = project)
+        Return frm
     End Function
-
-    ''' <summary>Types the file name into the file dialog and presses its Open or Save button.</summary>
-    Private Shared Sub AnswerFileDialog(file As String, button As String)
-        ' watched from this thread: calls into the window thread while Mono builds the dialog can stall it. The
-        ' dialog starts in the folder it was last left in (Mono keeps it per user); when that folder is gone it
-        ' says so in a message box first, which is answered.
-        Dim d As Form = WaitFor(Function()
-                                    Dim box As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.GetType().FullName.Contains("MessageBox") AndAlso f.Visible)
-                                    If box IsNot Nothing Then
-                                        Thread.Sleep(500)
-                                        UI(Sub() Ctl(Of Button)(box, text:="OK")?.PerformClick())
-                                        Return Nothing
-                                    End If
-                                    Return Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.GetType().FullName.Contains("CommonDialog") AndAlso f.Visible)
-                                End Function, "the file dialog", False)
-        Thread.Sleep(500)
-        UI(Sub()
-               d.Controls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = file
-               Ctl(Of Button)(d, text:=button).PerformClick()
-           End Sub)
-        WaitFor(Function() If(d.Visible, Nothing, d), "the file dialog to close")
-    End Sub
 
     ''' <summary>Waits for a form to show, answering the dialogs it opens on the way (OK to messages, Cancel to file dialogs).</summary>
     Private Shared Function WaitForForm(name As String) As Form

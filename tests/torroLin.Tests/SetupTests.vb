@@ -184,10 +184,7 @@ Public Class SetupTests
     Private Shared Sub StartSetup()
         Dim t As New Thread(Sub()
                                 Try
-                                    MainForm = WaitFor(Function() Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.GetType().Name = "frmMain" AndAlso f.Visible), "the host window", False)
-                                    ' the host has loaded its plug-ins (its status line, set last) and waits for the user
-                                    WaitFor(Function() If(MainForm.Controls.OfType(Of StatusStrip)().First().Items(0).Text = "", Nothing, MainForm), "the plug-ins to load")
-                                    Thread.Sleep(500)
+                                    WaitHost()
                                     ' the layers on the map, as File > Add Layer adds them (the host's IMapWin, late bound: the
                                     ' host has its own copy of the interface library)
                                     Dim mapWin As Object = MainForm.GetType().GetField("mMapWin", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(MainForm)
@@ -310,18 +307,11 @@ Public Class SetupTests
         Dim lspc As ToolStripMenuItem = WaitFor(Function() CType(MainForm.MainMenuStrip.Items("mnuLSPC"), ToolStripMenuItem), "the plug-in's menu")
         Later(Sub() lspc.DropDownItems("mnuLSPCBasins").PerformClick())
         AnswerFileDialog(project, "Save")
-        ' shown and activated (Activated gives it its project folder)
-        Return WaitFor(Function() Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.GetType().Name = "frmLSPCBasins" AndAlso f.Visible AndAlso Ctl(Of Label)(f, "lblProject").Text = project), "the project form")
+        Dim frm As Form = WaitFor(Function() Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.GetType().Name = "frmLSPCBasins" AndAlso f.Visible), "the project form")
+        ' Activated gives it its project folder
+        WaitActivated(frm, Function() Ctl(Of Label)(frm, "lblProject").Text = project)
+        Return frm
     End Function
-
-    Private Shared Sub AnswerFileDialog(file As String, button As String)
-        Dim d As Form = WaitFor(Function() Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.GetType().FullName.Contains("CommonDialog") AndAlso f.Visible), "the file dialog")
-        UI(Sub()
-               d.Controls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = file
-               Ctl(Of Button)(d, text:=button).PerformClick()
-           End Sub)
-        WaitFor(Function() If(d.Visible, Nothing, d), "the file dialog to close")
-    End Sub
 
     Private Shared Function AllText(root As Control) As IEnumerable(Of String)
         Return {root.Text}.Concat(root.Controls.Cast(Of Control).SelectMany(Function(c) AllText(c)))

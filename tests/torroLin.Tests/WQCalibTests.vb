@@ -266,7 +266,7 @@ Public Class WQCalibTests
     Private Shared Sub Start(steps As Action(Of String()))
         Dim t As New Thread(Sub()
                                 Try
-                                    MainForm = WaitFor(Function() Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.GetType().Name = "frmMain" AndAlso f.Visible), "the host window", False)
+                                    WaitHost()
                                     steps(CType(AppDomain.CurrentDomain.GetData("data"), String()))
                                 Catch ex As Exception
                                     AppDomain.CurrentDomain.SetData("error", If(TypeOf ex Is TargetInvocationException, ex.InnerException, ex).ToString())
@@ -298,14 +298,14 @@ Public Class WQCalibTests
                                   End Function, "the water-quality form")
         UI(Sub() Ctl(Of TextBox)(frm, "txtInput").Text = data(0))
         Later(Sub() Ctl(Of Button)(frm, "btnObsFile").PerformClick())
-        AnswerOpenFile(frm, data(1))
+        AnswerFileDialog(data(1))
         WaitFor(Function() If(Ctl(Of ComboBox)(frm, "cboStation").Items.Count > 0, frm, Nothing), "the stations")
         UI(Sub()
                Ctl(Of RadioButton)(frm, "optText").Checked = True
                Ctl(Of TextBox)(frm, "txtRatio").Text = data(3)
            End Sub)
         Later(Sub() Ctl(Of Button)(frm, "btnImportNWIS").PerformClick())
-        AnswerOpenFile(frm, data(2))
+        AnswerFileDialog(data(2))
 
         Dim menu As MenuStrip = frm.MainMenuStrip
         Dim tabs As TabControl = UI(Function() Ctl(Of TabControl)(frm, "tabWQ"))
@@ -350,16 +350,6 @@ Public Class WQCalibTests
                 End Function, what)
     End Sub
 
-    Private Shared Sub AnswerOpenFile(owner As Form, file As String)
-        Dim d As Form = WaitFor(Function() Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) IsFileDialog(f) AndAlso f.Visible), "the file dialog")
-        Thread.Sleep(DialogSettle)
-        UI(Sub()
-               d.Controls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = file
-               Ctl(Of Button)(d, text:="Open").PerformClick()
-           End Sub)
-        WaitFor(Function() If(d.Visible, Nothing, owner), "the file dialog to close")
-    End Sub
-
     ''' <summary>
     ''' A file dialog is answered once it has been open a while: Mono's dialog makes thumbnails of the images in
     ''' its folder on a thread of its own, and closing it while that thread works can deadlock the window.
@@ -373,11 +363,6 @@ Public Class WQCalibTests
             SeenAt = Date.Now
         End If
         Return (Date.Now - SeenAt).TotalMilliseconds > DialogSettle
-    End Function
-
-    ''' <summary>Mono's file dialogs are forms of type CommonDialog+DialogForm.</summary>
-    Private Shared Function IsFileDialog(f As Form) As Boolean
-        Return f.GetType().FullName.Contains("CommonDialog") OrElse f.GetType().FullName.Contains("FileDialog")
     End Function
 
     Private Shared Function AllText(root As Control) As IEnumerable(Of String)

@@ -275,10 +275,7 @@ Public Class WeatherDriver
 
     Private Shared Sub Drive(scenario As String, result As String, data As String())
         Try
-            MainForm = WaitFor(Function() Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.GetType().Name = "frmMain" AndAlso f.Visible), "the host window", False)
-            ' the host has loaded its plug-ins and shown its status (the last step of its start)
-            WaitFor(Function() If(MainForm.Controls.OfType(Of StatusStrip)().First().Items(0).Text <> "", MainForm, Nothing), "the plug-ins to load")
-            Thread.Sleep(500)
+            WaitHost()
             If scenario = "text" Then WriteAirFilesFromText(data) Else WriteAirFiles(data)
         Catch ex As Exception
             Results("error") = If(TypeOf ex Is TargetInvocationException, ex.InnerException, ex).ToString()
@@ -385,6 +382,7 @@ Public Class WeatherDriver
                                       Return Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.GetType().Name = "frmLSPCBasins" AndAlso f.Visible)
                                   End Function, "the project form")
         If opening.Count > 0 Then Throw New Exception("message while opening the project form: " & String.Join(" | ", opening))
+        WaitActivated(frm, Function() Ctl(Of Label)(frm, "lblProject").Text = data(0))
         UI(Sub()
                Ctl(Of TextBox)(frm, "txtWeaDB").Text = data(1)
                Ctl(Of TextBox)(frm, "txtImportGIS").Text = data(2)
@@ -400,18 +398,6 @@ Public Class WeatherDriver
                 End Function, "the project to be created")
         Return frm
     End Function
-
-    ''' <summary>Types the file name into the file dialog and presses its Open or Save button.</summary>
-    Private Shared Sub AnswerFileDialog(file As String, button As String)
-        ' watched from this thread: calls into the window thread while Mono builds the dialog can stall it
-        Dim d As Form = WaitFor(Function() Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.GetType().FullName.Contains("CommonDialog") AndAlso f.Visible), "the file dialog", False)
-        Thread.Sleep(500)
-        UI(Sub()
-               d.Controls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = file
-               Ctl(Of Button)(d, text:=button).PerformClick()
-           End Sub)
-        WaitFor(Function() If(d.Visible, Nothing, d), "the file dialog to close")
-    End Sub
 
 
 
