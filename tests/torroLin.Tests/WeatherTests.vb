@@ -231,7 +231,7 @@ Public Class WeatherTests
         si.EnvironmentVariables("MONO_IOMAP") = "all"
         si.EnvironmentVariables("WEATHER_DRIVER") = scenario & vbTab & result & vbTab & String.Join(vbTab, data)
         Using host As Process = Process.Start(si)
-            If Not host.WaitForExit(4 * Timeout) Then
+            If Not host.WaitForExit(2 * Timeout) Then
                 host.Kill()
                 Throw New TimeoutException("the host did not close (a step or dialog hung)")
             End If
@@ -349,7 +349,10 @@ Public Class WeatherDriver
         ' View (enabled once Write has finished) shows the first file's rows
         WaitFor(Function() If(Ctl(Of Button)(wea, "btnView").Enabled, wea, Nothing), "Write to finish")
         Later(Sub() Ctl(Of Button)(wea, "btnView").PerformClick())
-        Dim view As Form = WaitFor(Function() Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.GetType().Name = "frmAirfile" AndAlso f.Visible), "the air file view")
+        ' a modal window: watched from this thread, as the file dialog is (calls into the window thread while Mono
+        ' builds it can stall it), and looked at once it has settled
+        Dim view As Form = WaitFor(Function() Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.GetType().Name = "frmAirfile" AndAlso f.Visible), "the air file view", False)
+        Thread.Sleep(1000)
         Results("view") = UI(Function() view.Text & " " & Ctl(Of DataGridView)(view).Rows.Cast(Of DataGridViewRow).Count(Function(r) Not r.IsNewRow))
         UI(Sub() Ctl(Of Button)(view, "btnOK").PerformClick())
         Results("processed") = IsProcessed(frm)
