@@ -148,7 +148,15 @@ Public Class WeatherTests
     <Fact>
     Public Sub AirFilesFromTextFiles()
         Dim data As String() = NewProject("text")
-        Dim r As Dictionary(Of String, String) = RunHost("text", data)
+        Dim r As Dictionary(Of String, String)
+        Try
+            r = RunHost("text", data)
+        Catch ex As TimeoutException
+            ' Mono's window thread now and then stops taking the driver's calls at the modal view, and the host
+            ' never closes: a second project is tried once
+            data = NewProject("text-again")
+            r = RunHost("text", data)
+        End Try
         Assert.Equal("Generated 2 AirFiles", r("messages"))
         Assert.Equal("WeatherFile :   " & AirFiles(0) & " 3", r("view"))
         Dim weather As String = Path.Combine(Path.GetDirectoryName(data(0)), "Weather")
