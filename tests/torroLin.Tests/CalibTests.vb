@@ -99,7 +99,7 @@ Public Class CalibTests
         Next
         File.WriteAllLines(Path.Combine(dir, "gage.txt"), lines)
 
-        Dim domain As AppDomain = RunHost(AddressOf StartCalib, "text", Path.Combine(dir, "model.inp"), Path.Combine(dir, "gage.txt"), "2", "t1")
+        Dim domain As AppDomain = fx.RunHost(AddressOf StartCalib, 4 * Timeout, {"text", Path.Combine(dir, "model.inp"), Path.Combine(dir, "gage.txt"), "2", "t1"})
 
         Dim window = sim.Where(Function(p) p.Key >= start).ToList()
         Dim s() As Double = window.Select(Function(p) p.Value).ToArray()
@@ -175,7 +175,7 @@ Public Class CalibTests
         File.WriteAllLines(Path.Combine(nwis, site & ".csv"), lines)
         Environment.SetEnvironmentVariable("NWIS_DATA_DIR", nwis)
 
-        Dim domain As AppDomain = RunHost(AddressOf StartCalib, "nwis", Path.Combine(dir, "model.inp"), site, "1", "n1")
+        Dim domain As AppDomain = fx.RunHost(AddressOf StartCalib, 4 * Timeout, {"nwis", Path.Combine(dir, "model.inp"), site, "1", "n1"})
 
         Dim script As String = File.ReadAllText(Path.Combine(fx.OutDir, "Plugins", "LSPC", "tsproc", "nwis.R"))
         Assert.Contains("readNWISdv('" & site & "','00060','2005-01-01','')", script)
@@ -193,49 +193,9 @@ Public Class CalibTests
 
     ' ---- the host and its driver (run in the host's domain)
 
-    Private Function RunHost(driver As CrossAppDomainDelegate, ParamArray data As String()) As AppDomain
-        Dim domain As AppDomain = AppDomain.CreateDomain("MapWindow" & Guid.NewGuid().ToString("N"), Nothing, AppDomain.CurrentDomain.SetupInformation)
-        domain.SetData("data", data)
-        domain.DoCallBack(driver)
-        Dim failed As Exception = Nothing
-        Dim app As New Thread(Sub()
-                                  Try
-                                      domain.ExecuteAssembly(Path.Combine(fx.OutDir, "MapWindow.exe"))
-                                  Catch ex As Exception
-                                      failed = ex
-                                  End Try
-                              End Sub)
-        app.IsBackground = True
-        app.Start()
-        If Not app.Join(4 * Timeout) Then Throw New TimeoutException("the host did not close (a step or dialog hung); last step: " & CStr(domain.GetData("step")) & " " & CStr(domain.GetData("error")))
-        If failed IsNot Nothing Then Throw failed
-        Dim err As String = CStr(domain.GetData("error"))
-        If err IsNot Nothing Then Throw New Xunit.Sdk.XunitException(err)
-        Return domain
-    End Function
-
 
     Private Shared Sub StartCalib()
-        Dim t As New Thread(Sub()
-                                Try
-                                    WaitHost()
-                                    Calib(CType(AppDomain.CurrentDomain.GetData("data"), String()))
-                                Catch ex As Exception
-                                    AppDomain.CurrentDomain.SetData("error", If(TypeOf ex Is TargetInvocationException, ex.InnerException, ex).ToString())
-                                    ' close what is left open (a modal dialog keeps the host from exiting)
-                                    Try
-                                        UI(Sub()
-                                               For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(o) o IsNot MainForm).ToList()
-                                                   f.Close()
-                                               Next
-                                           End Sub)
-                                    Catch
-                                    End Try
-                                End Try
-                                If MainForm IsNot Nothing Then MainForm.BeginInvoke(New Action(AddressOf Application.Exit))
-                            End Sub)
-        t.IsBackground = True
-        t.Start()
+        Drive(AddressOf Calib)
     End Sub
 
     ''' <summary>

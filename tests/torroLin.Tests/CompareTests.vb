@@ -74,7 +74,7 @@ Public Class CompareTests
         Dim dir As String = NewFolder("compare")
         Dim inp1 As String = RunModel(dir, "base", 1.0, 0.5, 1000, 6)
         Dim inp2 As String = RunModel(dir, "wetter", 1.1, 0.4, 2500, 8)
-        Dim domain As AppDomain = RunHost(AddressOf StartCompare, inp1, inp2)
+        Dim domain As AppDomain = fx.RunHost(AddressOf StartCompare, 4 * Timeout, {inp1, inp2})
 
         ' the years of each run come from its input file
         Assert.Equal({"2005", "2007", "2005", "2007"}, CType(domain.GetData("years"), String()))
@@ -120,7 +120,7 @@ Public Class CompareTests
         Dim dir As String = NewFolder("years")
         Dim inp1 As String = RunModel(dir, "base", 1.0, 0.5, 1000, 6)
         Dim inp2 As String = RunModel(dir, "short", 1.1, 0.4, 2500, 8, "12/31/2006")
-        Dim domain As AppDomain = RunHost(AddressOf StartYears, inp1, inp2)
+        Dim domain As AppDomain = fx.RunHost(AddressOf StartYears, 4 * Timeout, {inp1, inp2})
 
         ' 2005-2007 against 2005-2006: no day-by-day statistics and no tests, flow metrics of each run still
         Assert.Equal({"2005", "2007", "2005", "2006"}, CType(domain.GetData("years"), String()))
@@ -136,35 +136,14 @@ Public Class CompareTests
 
     ' ---- the host and its driver (run in the host's domain)
 
-    Private Function RunHost(driver As CrossAppDomainDelegate, ParamArray data As String()) As AppDomain
-        Dim domain As AppDomain = AppDomain.CreateDomain("MapWindow" & Guid.NewGuid().ToString("N"), Nothing, AppDomain.CurrentDomain.SetupInformation)
-        domain.SetData("data", data)
-        domain.DoCallBack(driver)
-        Dim failed As Exception = Nothing
-        Dim app As New Thread(Sub()
-                                  Try
-                                      domain.ExecuteAssembly(Path.Combine(fx.OutDir, "MapWindow.exe"))
-                                  Catch ex As Exception
-                                      failed = ex
-                                  End Try
-                              End Sub)
-        app.IsBackground = True
-        app.Start()
-        If Not app.Join(4 * Timeout) Then Throw New TimeoutException("the host did not close (a step or dialog hung); last step: " & CStr(domain.GetData("step")))
-        If failed IsNot Nothing Then Throw failed
-        Dim err As String = CStr(domain.GetData("error"))
-        If err IsNot Nothing Then Throw New Xunit.Sdk.XunitException(err)
-        Return domain
-    End Function
-
     Shared Compare As Form
 
     Private Shared Sub StartCompare()
-        Start(AddressOf CompareRuns)
+        Drive(AddressOf CompareRuns)
     End Sub
 
     Private Shared Sub StartYears()
-        Start(Sub(data)
+        Drive(Sub(data)
                   OpenAndPick(data, False)
                   Later(Sub() Member(Of ToolStripMenuItem)("mnuCompHyd").PerformClick())
                   WaitCompared()
@@ -176,26 +155,6 @@ Public Class CompareTests
                   WaitCompared()
                   SendGrid("dgvCompStats", "stats2")
               End Sub)
-    End Sub
-
-    Private Shared Sub Start(steps As Action(Of String()))
-        Dim t As New Thread(Sub()
-                                Try
-                                    WaitHost()
-                                    steps(CType(AppDomain.CurrentDomain.GetData("data"), String()))
-                                Catch ex As Exception
-                                    AppDomain.CurrentDomain.SetData("error", If(TypeOf ex Is TargetInvocationException, ex.InnerException, ex).ToString())
-                                End Try
-                                ' a dialog left open by a failed step would keep the host from closing
-                                If MainForm IsNot Nothing Then MainForm.BeginInvoke(New Action(Sub()
-                                                                                                 For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(o) o.Modal).ToList()
-                                                                                                     f.Close()
-                                                                                                 Next
-                                                                                                 Application.Exit()
-                                                                                             End Sub))
-                            End Sub)
-        t.IsBackground = True
-        t.Start()
     End Sub
 
     Private Shared Sub CompareRuns(data As String())

@@ -32,6 +32,33 @@ Friend Module HostDriver
         Return Nothing
     End Function
 
+    ''' <summary>
+    ''' Starts the driver's thread: once the host has started, the steps on the data the test handed over. A step that
+    ''' fails leaves its error for the test and closes what it left open (a modal dialog keeps the host from
+    ''' exiting); then the host exits.
+    ''' </summary>
+    Friend Sub Drive(steps As Action(Of String()))
+        Dim t As New Thread(Sub()
+                                Try
+                                    WaitHost()
+                                    steps(CType(AppDomain.CurrentDomain.GetData("data"), String()))
+                                Catch ex As Exception
+                                    AppDomain.CurrentDomain.SetData("error", If(TypeOf ex Is Reflection.TargetInvocationException, ex.InnerException, ex).ToString())
+                                    Try
+                                        UI(Sub()
+                                               For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(o) o IsNot MainForm).ToList()
+                                                   f.Close()
+                                               Next
+                                           End Sub)
+                                    Catch
+                                    End Try
+                                End Try
+                                If MainForm IsNot Nothing Then MainForm.BeginInvoke(New Action(AddressOf Application.Exit))
+                            End Sub)
+        t.IsBackground = True
+        t.Start()
+    End Sub
+
     ''' <summary>Waits for the host's window and the end of its start: it has loaded its plug-ins and shown its status.</summary>
     Friend Sub WaitHost()
         MainForm = Poll(Function() Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.GetType().Name = "frmMain" AndAlso f.Visible), "the host window")

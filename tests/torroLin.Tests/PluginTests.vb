@@ -104,6 +104,32 @@ Public Class HostFixture
         End Get
     End Property
 
+    ''' <summary>
+    ''' Runs the host in a domain of its own, the driver (a start in that domain) handed the data and the layers;
+    ''' returns the domain once the host has closed, or throws what the driver or the host failed with.
+    ''' </summary>
+    Public Function RunHost(driver As CrossAppDomainDelegate, timeout As Integer, data As String(), Optional layers As String() = Nothing) As AppDomain
+        Dim domain As AppDomain = AppDomain.CreateDomain("MapWindow" & Guid.NewGuid().ToString("N"), Nothing, AppDomain.CurrentDomain.SetupInformation)
+        domain.SetData("data", data)
+        domain.SetData("layers", layers)
+        domain.DoCallBack(driver)
+        Dim failed As Exception = Nothing
+        Dim app As New Thread(Sub()
+                                  Try
+                                      domain.ExecuteAssembly(Path.Combine(OutDir, "MapWindow.exe"))
+                                  Catch ex As Exception
+                                      failed = ex
+                                  End Try
+                              End Sub)
+        app.IsBackground = True
+        app.Start()
+        If Not app.Join(timeout) Then Throw New TimeoutException("the host did not close (a step or dialog hung); last step: " & CStr(domain.GetData("step")) & " " & CStr(domain.GetData("error")))
+        If failed IsNot Nothing Then Throw failed
+        Dim err As String = CStr(domain.GetData("error"))
+        If err IsNot Nothing Then Throw New Xunit.Sdk.XunitException(err)
+        Return domain
+    End Function
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Try
             Directory.Delete(Data, True)
@@ -127,34 +153,11 @@ Public Class PluginTests
         fx = fixture
     End Sub
 
-    ''' <summary>Runs the host on the layers with the given driver; returns the host domain after the host has closed.</summary>
-    Private Function RunHost(driver As CrossAppDomainDelegate, ParamArray data As String()) As AppDomain
-        Dim domain As AppDomain = AppDomain.CreateDomain("MapWindow" & Guid.NewGuid().ToString("N"), Nothing, AppDomain.CurrentDomain.SetupInformation)
-        domain.SetData("data", data)
-        domain.SetData("layers", fx.Layers)
-        domain.DoCallBack(driver)
-        Dim failed As Exception = Nothing
-        Dim app As New Thread(Sub()
-                                  Try
-                                      domain.ExecuteAssembly(Path.Combine(fx.OutDir, "MapWindow.exe"))
-                                  Catch ex As Exception
-                                      failed = ex
-                                  End Try
-                              End Sub)
-        app.IsBackground = True
-        app.Start()
-        If Not app.Join(4 * Timeout) Then Throw New TimeoutException("the host did not close (a step or dialog hung); last step: " & CStr(domain.GetData("step")) & " " & CStr(domain.GetData("error")))
-        If failed IsNot Nothing Then Throw failed
-        Dim err As String = CStr(domain.GetData("error"))
-        If err IsNot Nothing Then Throw New Xunit.Sdk.XunitException(err)
-        Return domain
-    End Function
-
     <Fact>
     Public Sub PluginAddsItsMenuAndOpensEachForm()
         Dim project As String = Path.Combine(fx.Data, "menus", "menus.lpj")
         Directory.CreateDirectory(Path.GetDirectoryName(project))
-        Dim domain As AppDomain = RunHost(AddressOf StartOpenForms, project)
+        Dim domain As AppDomain = fx.RunHost(AddressOf StartOpenForms, 4 * Timeout, {project}, fx.Layers)
         Assert.Equal({"mnuLSPCBasins", "mnuLSPCCalib", "mnuLSPCCalibWQ", "mnuLSPCCompare"}, CType(domain.GetData("menu"), String()))
         Assert.Equal({"frmLSPCBasins", "frmCalib", "frmCalibWQ", "frmModelCompare"}, CType(domain.GetData("opened"), String()))
         ' a project file named in the dialog that did not exist is created (empty) for the new project
@@ -167,7 +170,7 @@ Public Class PluginTests
         Directory.CreateDirectory(dir)
         Dim project As String = Path.Combine(dir, "basin.lpj")
         Dim wdm As String = Path.Combine(fx.Data, "met.wdm"), gis As String = Path.Combine(fx.Data, "basin_GIS.txt")
-        Dim domain As AppDomain = RunHost(AddressOf StartCreateProject, project, wdm, gis)
+        Dim domain As AppDomain = fx.RunHost(AddressOf StartCreateProject, 4 * Timeout, {project, wdm, gis}, fx.Layers)
 
         ' the project file, the database copied from the template, the folders and the model engine
         Dim settings As Dictionary(Of String, String) = File.ReadAllLines(project).ToDictionary(Function(l) l.Substring(0, l.IndexOf("="c)), Function(l) l.Substring(l.IndexOf("="c) + 1))
@@ -210,40 +213,26 @@ Public Class PluginTests
 
 
     Private Shared Sub StartOpenForms()
-        Start(AddressOf OpenForms)
+        Drive(Sub(data)
+                  AddLayers()
+                  OpenForms(data)
+              End Sub)
     End Sub
 
     Private Shared Sub StartCreateProject()
-        Start(AddressOf CreateProject)
+        Drive(Sub(data)
+                  AddLayers()
+                  CreateProject(data)
+              End Sub)
     End Sub
 
-    Private Shared Sub Start(steps As Action(Of String()))
-        Dim t As New Thread(Sub()
-                                Try
-                                    WaitHost()
-                                    ' the user adds the layers: File > Add Layer...
-                                    Dim add As ToolStripItem = UI(Function() CType(MainForm.MainMenuStrip.Items("mnuFile"), ToolStripMenuItem).DropDownItems("mnuAddLayer"))
-                                    For Each layer As String In CType(AppDomain.CurrentDomain.GetData("layers"), String())
-                                        Later(Sub() add.PerformClick())
-                                        AnswerFileDialog(layer, "Open")
-                                    Next
-                                    steps(CType(AppDomain.CurrentDomain.GetData("data"), String()))
-                                Catch ex As Exception
-                                    AppDomain.CurrentDomain.SetData("error", If(TypeOf ex Is TargetInvocationException, ex.InnerException, ex).ToString())
-                                    ' close what is left open (a modal dialog keeps the host from exiting)
-                                    Try
-                                        UI(Sub()
-                                               For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(o) o IsNot MainForm).ToList()
-                                                   f.Close()
-                                               Next
-                                           End Sub)
-                                    Catch
-                                    End Try
-                                End Try
-                                If MainForm IsNot Nothing Then MainForm.BeginInvoke(New Action(AddressOf Application.Exit))
-                            End Sub)
-        t.IsBackground = True
-        t.Start()
+    ''' <summary>The user adds the layers: File > Add Layer...</summary>
+    Private Shared Sub AddLayers()
+        Dim add As ToolStripItem = UI(Function() CType(MainForm.MainMenuStrip.Items("mnuFile"), ToolStripMenuItem).DropDownItems("mnuAddLayer"))
+        For Each layer As String In CType(AppDomain.CurrentDomain.GetData("layers"), String())
+            Later(Sub() add.PerformClick())
+            AnswerFileDialog(layer, "Open")
+        Next
     End Sub
 
     Private Shared Sub OpenForms(data As String())

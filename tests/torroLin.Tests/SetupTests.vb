@@ -66,7 +66,7 @@ Public Class SetupTests
         Dim data As String() = NewProject("setup", "NLDAS", True, layers)
         Dim dir As String = Path.GetDirectoryName(data(1))
         Dim db As String = Path.Combine(dir, "basin", "basin.mdb"), dmr As String = data(3)
-        Dim domain As AppDomain = RunHost(AddressOf StartSetup, layers, data)
+        Dim domain As AppDomain = fx.RunHost(AddressOf StartSetup, 5 * Timeout, data, layers)
         Dim air As String() = AirFiles("NLDAS")
 
         ' The setup file: the database and the DMR file, then the tables.
@@ -141,7 +141,7 @@ Public Class SetupTests
         Dim layers As String() = Nothing
         Dim data As String() = NewProject("observed", "NCDC", False, layers)
         Dim db As String = Path.Combine(Path.GetDirectoryName(data(0)), "basin.mdb")
-        RunHost(AddressOf StartSetup, layers, data)
+        fx.RunHost(AddressOf StartSetup, 5 * Timeout, data, layers)
 
         ' the database alone on the first line; no discharge or withdrawal tables; precipitation from the
         ' nearest observed station
@@ -156,58 +156,19 @@ Public Class SetupTests
         Assert.Equal({"1," & air(0), "2," & air(1)}, Query(db, "SELECT WFILEID, FILENAME FROM WeatherFileNames ORDER BY WFILEID"))
     End Sub
 
-    Private Function RunHost(driver As CrossAppDomainDelegate, layers As String(), ParamArray data As String()) As AppDomain
-        Dim domain As AppDomain = AppDomain.CreateDomain("MapWindow" & Guid.NewGuid().ToString("N"), Nothing, AppDomain.CurrentDomain.SetupInformation)
-        domain.SetData("data", data)
-        domain.SetData("layers", layers)
-        domain.DoCallBack(driver)
-        Dim failed As Exception = Nothing
-        Dim app As New Thread(Sub()
-                                  Try
-                                      domain.ExecuteAssembly(Path.Combine(fx.OutDir, "MapWindow.exe"))
-                                  Catch ex As Exception
-                                      failed = ex
-                                  End Try
-                              End Sub)
-        app.IsBackground = True
-        app.Start()
-        If Not app.Join(5 * Timeout) Then Throw New TimeoutException("the host did not close (a step or dialog hung); last step: " & CStr(domain.GetData("step")))
-        If failed IsNot Nothing Then Throw failed
-        Dim err As String = CStr(domain.GetData("error"))
-        If err IsNot Nothing Then Throw New Xunit.Sdk.XunitException(err)
-        Return domain
-    End Function
-
     ' ---- in the host's domain
 
 
     Private Shared Sub StartSetup()
-        Dim t As New Thread(Sub()
-                                Try
-                                    WaitHost()
-                                    ' the layers on the map, as File > Add Layer adds them (the host's IMapWin, late bound: the
-                                    ' host has its own copy of the interface library)
-                                    Dim mapWin As Object = MainForm.GetType().GetField("mMapWin", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(MainForm)
-                                    For Each layer As String In CType(AppDomain.CurrentDomain.GetData("layers"), String())
-                                        UI(Sub() mapWin.Layers.Add(layer))
-                                    Next
-                                    Setup(CType(AppDomain.CurrentDomain.GetData("data"), String()))
-                                Catch ex As Exception
-                                    AppDomain.CurrentDomain.SetData("error", If(TypeOf ex Is TargetInvocationException, ex.InnerException, ex).ToString())
-                                    ' close what is left open (a modal dialog keeps the host from exiting)
-                                    Try
-                                        UI(Sub()
-                                               For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(o) o IsNot MainForm).ToList()
-                                                   f.Close()
-                                               Next
-                                           End Sub)
-                                    Catch
-                                    End Try
-                                End Try
-                                If MainForm IsNot Nothing Then MainForm.BeginInvoke(New Action(AddressOf Application.Exit))
-                            End Sub)
-        t.IsBackground = True
-        t.Start()
+        Drive(Sub(data)
+                  ' the layers on the map, as File > Add Layer adds them (the host's IMapWin, late bound: the
+                  ' host has its own copy of the interface library)
+                  Dim mapWin As Object = MainForm.GetType().GetField("mMapWin", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(MainForm)
+                  For Each layer As String In CType(AppDomain.CurrentDomain.GetData("layers"), String())
+                      UI(Sub() mapWin.Layers.Add(layer))
+                  Next
+                  Setup(data)
+              End Sub)
     End Sub
 
     ''' <summary>

@@ -218,40 +218,19 @@ Public Class WQCalibTests
         Dim cwd As String = Environment.CurrentDirectory
         Environment.CurrentDirectory = Path.GetDirectoryName(data(0))
         Try
-            Return RunHostHere(driver, data)
+            Return fx.RunHost(driver, 4 * Timeout, data)
         Finally
             Environment.CurrentDirectory = cwd
         End Try
     End Function
 
-    Private Function RunHostHere(driver As CrossAppDomainDelegate, data As String()) As AppDomain
-        Dim domain As AppDomain = AppDomain.CreateDomain("MapWindow" & Guid.NewGuid().ToString("N"), Nothing, AppDomain.CurrentDomain.SetupInformation)
-        domain.SetData("data", data)
-        domain.DoCallBack(driver)
-        Dim failed As Exception = Nothing
-        Dim app As New Thread(Sub()
-                                  Try
-                                      domain.ExecuteAssembly(Path.Combine(fx.OutDir, "MapWindow.exe"))
-                                  Catch ex As Exception
-                                      failed = ex
-                                  End Try
-                              End Sub)
-        app.IsBackground = True
-        app.Start()
-        If Not app.Join(4 * Timeout) Then Throw New TimeoutException("the host did not close (a step or dialog hung)")
-        If failed IsNot Nothing Then Throw failed
-        Dim err As String = CStr(domain.GetData("error"))
-        If err IsNot Nothing Then Throw New Xunit.Sdk.XunitException(err)
-        Return domain
-    End Function
-
 
     Private Shared Sub StartAnalysis()
-        Start(Sub(d) Analysis(d))
+        Drive(Sub(d) Analysis(d))
     End Sub
 
     Private Shared Sub StartLoadest()
-        Start(Sub(d)
+        Drive(Sub(d)
                   Dim frm As Form = Analysis(d)
                   Dim menu As MenuStrip = frm.MainMenuStrip
                   Later(Sub() menu.Items("mnuLoad").PerformClick())
@@ -261,20 +240,6 @@ Public Class WQCalibTests
                   SendGrid(frm, "dgvLoadestStats", "lestats")
                   AppDomain.CurrentDomain.SetData("lecharts", UI(Function() {Chart(frm, "zgvScat"), Chart(frm, "zgvLDC")}))
               End Sub)
-    End Sub
-
-    Private Shared Sub Start(steps As Action(Of String()))
-        Dim t As New Thread(Sub()
-                                Try
-                                    WaitHost()
-                                    steps(CType(AppDomain.CurrentDomain.GetData("data"), String()))
-                                Catch ex As Exception
-                                    AppDomain.CurrentDomain.SetData("error", If(TypeOf ex Is TargetInvocationException, ex.InnerException, ex).ToString())
-                                End Try
-                                If MainForm IsNot Nothing Then MainForm.BeginInvoke(New Action(AddressOf Application.Exit))
-                            End Sub)
-        t.IsBackground = True
-        t.Start()
     End Sub
 
     ''' <summary>LSPC > Water Quality Calibration: model input, observed csv, flow text file, ratio, Generate Analysis.</summary>
