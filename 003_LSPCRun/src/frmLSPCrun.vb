@@ -193,12 +193,15 @@ Public Class frmLSPCrun
             Dim processlist() As Process = Process.GetProcesses()
             If Not processlist.Any(Function(p) p.Id = ProcID) Then Return
             For Each theprocess As Process In processlist
-                Debug.WriteLine("Process name = " & theprocess.ProcessName)
-                If theprocess.ProcessName.Contains(ProcName) Then
-                    Debug.WriteLine("WindowStyle = " & theprocess.StartInfo.WindowStyle.ToString)
-                    modelRunning = True
-                    Return
-                End If
+                Try
+                    Debug.WriteLine("Process name = " & theprocess.ProcessName)
+                    If theprocess.ProcessName.Contains(ProcName) Then
+                        Debug.WriteLine("WindowStyle = " & theprocess.StartInfo.WindowStyle.ToString)
+                        modelRunning = True
+                        Return
+                    End If
+                Catch ex As InvalidOperationException ' the process has ended since the list was taken
+                End Try
             Next
         Loop
     End Sub
@@ -247,6 +250,8 @@ Public Class frmLSPCrun
         ' Rebinding forces the grid to redraw from the table.
         dgvInput.DataSource = Nothing
         dgvInput.DataSource = tblLSPCInp
+        ' Mono raises no RowsAdded for the rebound rows, so the buttons are set here too.
+        Call dgvInput_RowsAdded(dgvInput, Nothing)
     End Sub
 
     Private Sub btnClear_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnClear.Click
@@ -284,7 +289,7 @@ Public Class frmLSPCrun
                 inputFile = CStr(row(0))
                 OutFolder = CStr(row(1))
                 intIndex = tblLSPCInp.Rows.IndexOf(row)
-                ' lstOutFolder holds the folder read from the file when it was added. Its index
+                ' lstOutFolder holds the folder now written in the file. Its index
                 ' must match the table row, so the two lists and the table are always changed
                 ' together.
                 LSPCOutDir = lstOutFolder(intIndex)
@@ -292,7 +297,7 @@ Public Class frmLSPCrun
                 ' grid's folder. For example, stored C:\out\run1 and grid C:\out skip the rewrite,
                 ' while grid D:\out triggers it.
                 If LSPCOutDir.Contains(OutFolder) = False Then
-                    Call RewriteInputFile(inputFile, OutFolder, LSPCOutDir)
+                    If RewriteInputFile(inputFile, OutFolder, LSPCOutDir) Then lstOutFolder(intIndex) = OutFolder
                 End If
                 Call RunModel(LSPCRunFile)
 
@@ -343,8 +348,8 @@ Public Class frmLSPCrun
                 OldOutdir = CStr(dgvInput.Rows(curRow).Cells(1).Value)
 
                 Debug.WriteLine("datagrid click at row=" & ht.RowIndex.ToString & ", col=" & ht.ColumnIndex.ToString & ", out=" & OldOutdir)
-                ' Only the table cell changes here. lstOutFolder keeps the old folder, and btnRun
-                ' compares the two.
+                ' Only the table cell changes here. lstOutFolder keeps the folder in the file until
+                ' btnRun compares the two and rewrites the file.
                 tblLSPCInp.Rows.Item(curRow).Item(1) = SelectOutFolder(OldOutdir)
 
             End If

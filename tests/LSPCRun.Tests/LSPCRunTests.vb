@@ -80,42 +80,55 @@ Public Class LSPCRunTests
         Assert.False(AppDriver.UI(Function() AppDriver.Ctl(Of Button)(AppDriver.MainForm, "btnRun").Enabled))
     End Sub
 
-    ' ---- run: one row's output folder changed in the grid, the other kept; the model runs on both
+    ' ---- run: a row deleted, one row's output folder changed to a subfolder of its old one, the other kept;
+    ' the model runs on the rows left, and a second Run writes into the same folder again
     <Fact>
     Public Sub RunModels()
         Dim dir As String = NewFolder()
         Dim inpA As String = WriteInput(dir, "a.inp", Path.Combine(dir, "outA") & "/")
-        Dim inpB As String = WriteInput(dir, "b.inp", Path.Combine(dir, "outB") & "/")
-        Dim inpBText As String = File.ReadAllText(inpB)
-        Directory.CreateDirectory(Path.Combine(dir, "chosen"))
+        WriteInput(dir, "b.inp", Path.Combine(dir, "outB") & "/")
+        Dim inpC As String = WriteInput(dir, "c.inp", Path.Combine(dir, "outC") & "/")
+        Dim inpCText As String = File.ReadAllText(inpC)
+        Dim chosen As String = Path.Combine(dir, "outA", "chosen")
+        Directory.CreateDirectory(chosen)
         AppDriver.Run(NameOf(RunScript), dir)
 
-        ' row 1: the chosen folder was written into its input file, and the outputs are there
-        Assert.Contains(Path.Combine(dir, "chosen") & "   " & Path.Combine(dir, "met") & "/", File.ReadAllLines(inpA))
-        Dim rows As String() = File.ReadAllLines(Path.Combine(dir, "chosen", "101.out")).Where(Function(l) l.StartsWith("101" & vbTab)).ToArray()
+        ' row 1: the chosen folder was written into its input file once, and the outputs are there
+        Assert.Contains(chosen & "   " & Path.Combine(dir, "met") & "/", File.ReadAllLines(inpA))
+        Dim rows As String() = File.ReadAllLines(Path.Combine(chosen, "101.out")).Where(Function(l) l.StartsWith("101" & vbTab)).ToArray()
         Assert.Equal(10, rows.Length)
         Assert.Equal({"101", "2005", "1", "10"}, rows(9).Split(CChar(vbTab)).Take(4))
         Assert.False(File.Exists(Path.Combine(dir, "outA", "101.out")))
-        ' row 2: folder kept, input file unchanged, outputs in its folder
-        Assert.Equal(inpBText, File.ReadAllText(inpB))
-        Assert.True(File.Exists(Path.Combine(dir, "outB", "101.out")))
+        ' the deleted row did not run; the last row kept its folder and its input file
+        Assert.False(Directory.Exists(Path.Combine(dir, "outB")))
+        Assert.Equal(inpCText, File.ReadAllText(inpC))
+        Assert.True(File.Exists(Path.Combine(dir, "outC", "101.out")))
         Directory.Delete(dir, True)
     End Sub
 
     Public Shared Sub RunScript()
         Dim dir As String = AppDriver.Data(0)
-        For Each inp As String In {"a.inp", "b.inp"}
+        Dim chosen As String = Path.Combine(dir, "outA", "chosen")
+        For Each inp As String In {"a.inp", "b.inp", "c.inp"}
             AppDriver.Later(Sub() AppDriver.Click("btnAdd"))
             AppDriver.AnswerOpenFile(Path.Combine(dir, inp))
         Next
+        AppDriver.UI(Sub()
+                         AppDriver.Grid.ClearSelection()
+                         AppDriver.Grid.Rows(1).Selected = True
+                     End Sub)
+        AppDriver.Click("btnDel")
         AppDriver.PressCell(0, 1)
-        AppDriver.AnswerFolder(Path.Combine(dir, "chosen"))
-        Assert.Equal(Path.Combine(dir, "chosen"), AppDriver.Rows()(0).Split("|"c)(1))
+        AppDriver.AnswerFolder(chosen)
+        Assert.Equal(chosen, AppDriver.Rows()(0).Split("|"c)(1))
 
-        AppDriver.Click("btnRun")
-        For Each f As String In {Path.Combine(dir, "chosen", "101.out"), Path.Combine(dir, "outB", "101.out")}
-            AppDriver.WaitFor(Function() If(File.Exists(f), f, Nothing), f, False)
+        For run As Integer = 1 To 2
+            AppDriver.Click("btnRun")
+            For Each f As String In {Path.Combine(chosen, "101.out"), Path.Combine(dir, "outC", "101.out")}
+                AppDriver.WaitFor(Function() If(File.Exists(f), f, Nothing), f, False)
+            Next
+            AppDriver.WaitForEngines(dir)
+            If run = 1 Then File.Delete(Path.Combine(chosen, "101.out"))
         Next
-        AppDriver.WaitForEngines(dir)
     End Sub
 End Class
