@@ -121,8 +121,10 @@ Public Class frmModel
         dgvBasins.DataSource = dv
         dgvBasins.ClearSelection()
         ' The submodel list starts empty for each newly queried copy, so earlier picks do not
-        ' carry over.
+        ' carry over, on screen either.
         lstNewBasins.Clear()
+        dtNewSub.Rows.Clear()
+        btnSave.Enabled = False
 
     End Sub
 

@@ -107,20 +107,26 @@ Public Class LSPCSubModelTests
             Later(Sub() Ctl(Of Button)(MainForm, "btnOpen").PerformClick())
             AnswerFileDialog(data(0), "Open")
             Later(Sub() Ctl(Of Button)(MainForm, "btnSubmodel").PerformClick())
-            AnswerFileDialog(data(1), "Save")
+            AnswerFileDialog(data(1).Replace(".mdb", "1.mdb"), "Save")
 
             Dim grid As DataGridView = Ctl(Of DataGridView)(MainForm, "dgvBasins")
             WaitFor(Function() If(grid.Rows.Count > 0, grid, Nothing), "the subbasins listed")
             AppDomain.CurrentDomain.SetData("listed", UI(Function() grid.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells(0).Value)).ToArray()))
 
-            ' choose 101 and 103 in the list, as clicking them does, and add them
-            UI(Sub()
-                   For Each r As DataGridViewRow In grid.Rows
-                       r.Selected = CInt(r.Cells(0).Value) <> 102
-                   Next
-                   GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, New Object() {EventArgs.Empty})
-                   Ctl(Of Button)(MainForm, "btnAdd").PerformClick()
-               End Sub)
+            ' choose subbasins in the list, as clicking them does, and add them
+            Dim pick = Sub(keep As Func(Of Integer, Boolean)) UI(Sub()
+                                                                    For Each r As DataGridViewRow In grid.Rows
+                                                                        r.Selected = keep(CInt(r.Cells(0).Value))
+                                                                    Next
+                                                                    GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, New Object() {EventArgs.Empty})
+                                                                    Ctl(Of Button)(MainForm, "btnAdd").PerformClick()
+                                                                End Sub)
+            ' a pick for one copy is dropped, on screen too, when SubModel makes another copy
+            pick(Function(b) b = 102)
+            Later(Sub() Ctl(Of Button)(MainForm, "btnSubmodel").PerformClick())
+            AnswerFileDialog(data(1), "Save")
+            Assert.Equal({0, 0}, UI(Function() {Ctl(Of DataGridView)(MainForm, "dgvNewBasins").Rows.Count, If(Ctl(Of Button)(MainForm, "btnSave").Enabled, 1, 0)}))
+            pick(Function(b) b <> 102)
             Later(Sub() Ctl(Of Button)(MainForm, "btnSave").PerformClick())
             Dim box As Form = Dialog("the message box")
             UI(Sub() Ctl(Of Button)(box, text:="OK").PerformClick())
