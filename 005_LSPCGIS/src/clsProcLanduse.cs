@@ -309,6 +309,8 @@ namespace LSPCGIS
             catch (Exception e)
             {
                 MessageBox.Show("Error Processing LSPC GIS files!\r\n\r\n"+e.Message+"\r\n\r\n"+e.StackTrace);
+                writer.Close();
+                logwriter.Close();
                 fGIS.isProcGISErr = true;
             }
 

@@ -59,7 +59,8 @@ namespace LSPCGIS.Tests
         {
             WriteShapefile("soils.shp", "MUID", Tuple.Create<object, double, double>("AL001", 0, 450), Tuple.Create<object, double, double>("AL002", 450, 600));
 
-            string csv = Run("soils.shp", "");
+            // after a run in the same window that failed on a missing elevation grid
+            string csv = Run("soils.shp", "", failFirst: true);
 
             Assert.Equal(Expected(new Dictionary<string, double>(),
                 "101,AL001," + (90000 / 4046.856).ToString("0.00000"),
@@ -113,7 +114,7 @@ namespace LSPCGIS.Tests
             return string.Join(Environment.NewLine, lines) + Environment.NewLine;
         }
 
-        string Run(string soil, string sink)
+        string Run(string soil, string sink, bool failFirst = false)
         {
             var dialogs = new List<string>();
             using (var form = new frmGIS())
@@ -133,9 +134,16 @@ namespace LSPCGIS.Tests
                 form.txtBasin.Text = Path.Combine(dir, "basins.shp");
                 form.txtLanduse.Text = Path.Combine(dir, "landuse.tif");
                 form.txtImpervious.Text = Path.Combine(dir, "impervious.tif");
-                form.txtElev.Text = Path.Combine(dir, "elev.tif");
                 form.txtSoil.Text = Path.Combine(dir, soil);
                 form.txtSink.Text = sink == "" ? "" : Path.Combine(dir, sink);
+                if (failFirst)
+                {
+                    form.btnRun.PerformClick();
+                    Assert.True(form.isProcGISErr);
+                    Assert.Single(dialogs);
+                    dialogs.Clear();
+                }
+                form.txtElev.Text = Path.Combine(dir, "elev.tif");
                 form.btnRun.PerformClick();
 
                 Assert.Empty(dialogs);
