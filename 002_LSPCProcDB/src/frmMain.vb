@@ -64,6 +64,9 @@ Public Class frmMain
 
             btnSetup.Visible = False
             If Not ReadLSPCSetupFile(LSPCSetupFile) Then
+                ' A failed upload has closed the form already, and under Mono the quit message that
+                ' its close or Application.Exit sends is lost with it: the program ends here.
+                If Me.IsDisposed Then Environment.Exit(1)
                 Exit Sub
             End If
         End If

@@ -84,7 +84,7 @@ Public Class LSPCProcDBTests
 
     ''' <summary>
     ''' Runs the program in batch mode and answers each dialog it opens with Enter; returns the dialogs' titles.
-    ''' A run that opens no dialog for 10 s after its last one is stopped (see MissingDatabase).
+    ''' A run that opens no dialog for 10 s after its last one is stopped, and reported as not ended.
     ''' </summary>
     Private Function RunBatch(setup As String, ByRef exited As Boolean) As List(Of String)
         Dim si As New ProcessStartInfo("mono", """" & Path.Combine(fx.OutDir, "Plugins", "LSPC", "LSPCProcDB.exe") & """ """ & setup & """")
@@ -192,9 +192,9 @@ Public Class LSPCProcDBTests
         Dim exited As Boolean
         Dim dialogs As List(Of String) = RunBatch(WriteSetup(dir, db), exited)
 
-        ' The errors only: the database is not found, nothing is uploaded and no success is reported. (Under
-        ' Mono the program, whose error handler calls Application.Exit while the form loads, stays open
-        ' without a window afterwards: RunBatch stops it.)
+        ' The errors only: the database is not found, nothing is uploaded, no success is reported, and the
+        ' program ends by itself.
+        Assert.True(exited)
         Assert.NotEmpty(dialogs)
         Assert.All(dialogs, Sub(t) Assert.Equal("Error", t))
         Assert.False(File.Exists(db))
