@@ -458,10 +458,12 @@ Partial Public Class frmLSPCBasins
         ' The copied layer, as above: selecting the table tab has set SubbasinLayer to the chosen layer.
         lSubbasinLayerIndx = LayerIndex(lSubbasinLayerName)
         lReachLayerIndx = LayerIndex(Project.StreamLayer)
+        lPhyDataTable.Clear()
         FillWatershedPhysical(lPhyDataTable, lSubbasinLayerIndx, lReachLayerIndx)
         lPhyDataTable = Nothing
 
         Dim lTmdlDt As DataTable = LSPCDataSet.Tables(19)
+        lTmdlDt.Clear()
         FillTMDLTable(lTmdlDt)
         lTmdlDt = Nothing
     End Sub

@@ -83,7 +83,8 @@ Public Class SetupTests
         Assert.Equal(33, t("LandUseReclass").Count)
         ' the soil group of the largest area (W is no hydrologic group); DEFID 1 to 4 for A to D
         Assert.Equal({"@SUBBASIN,DEFID,COMMENT", "1,2,'B'", "2,3,'C'"}, t("ModelMapping"))
-        ' per subbasin and model land use (1 to 10): the grid's slope 0.05, and the mean elevation (m) in feet
+        ' per subbasin and model land use (1 to 10), once after two Calculates: the grid's slope 0.05, and the mean
+        ' elevation (m) in feet
         Assert.Equal(21, t("Watershed_Physical").Count)
         Assert.Equal("1,1,0.05,300,902,902", t("Watershed_Physical")(1))
         Assert.Equal("2,10,0.05,300,738,738", t("Watershed_Physical")(20))
@@ -226,6 +227,15 @@ Public Class SetupTests
                                                                          CType(Ctl(Of DataGridView)(frm, "dgvWQParam").DataSource, DataTable).Rows.Count.ToString,
                                                                          CType(Ctl(Of DataGridView)(frm, "dgvSelParm").DataSource, DataTable).Rows.Count.ToString,
                                                                          CType(Ctl(Of DataGridView)(frm, "dgvOtherParam").DataSource, DataTable).Rows.Count.ToString}))
+
+        ' Calculate again, back on the hydrology tabs with the reach layer chosen anew: the tables are refilled, not added to
+        UI(Sub()
+               item("mnuHydrology").PerformClick()
+               Ctl(Of ComboBox)(frm, "cboReach").SelectedIndex = -1
+               Ctl(Of ComboBox)(frm, "cboReach").SelectedItem = "streams"
+           End Sub)
+        Later(Sub() item("mnuCalculate").PerformClick())
+        WaitFor(Function() If(NoMessage("calculating again") AndAlso item("mnuCalculate").Visible, Nothing, frm), "the second calculation")
 
         ' Upload: the window's thread waits for the uploader, whose message (a window of its own, no title) is
         ' answered here; the flag is queued behind the click.
