@@ -44,19 +44,24 @@ Friend Module HostDriver
                                     steps(CType(AppDomain.CurrentDomain.GetData("data"), String()))
                                 Catch ex As Exception
                                     AppDomain.CurrentDomain.SetData("error", If(TypeOf ex Is Reflection.TargetInvocationException, ex.InnerException, ex).ToString())
-                                    Try
-                                        UI(Sub()
-                                               For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(o) o IsNot MainForm).ToList()
-                                                   f.Close()
-                                               Next
-                                           End Sub)
-                                    Catch
-                                    End Try
+                                    CloseLeftOpen()
                                 End Try
                                 If MainForm IsNot Nothing Then MainForm.BeginInvoke(New Action(AddressOf Application.Exit))
                             End Sub)
         t.IsBackground = True
         t.Start()
+    End Sub
+
+    ''' <summary>Closes the forms a failed step left open over the host window (a modal dialog keeps the host from closing).</summary>
+    Friend Sub CloseLeftOpen()
+        Try
+            UI(Sub()
+                   For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(o) o IsNot MainForm).ToList()
+                       f.Close()
+                   Next
+               End Sub)
+        Catch
+        End Try
     End Sub
 
     ''' <summary>Waits for the host's window and the end of its start: it has loaded its plug-ins and shown its status.</summary>

@@ -287,15 +287,7 @@ Public Class WeatherDriver
             If scenario = "text" Then WriteAirFilesFromText(data) Else WriteAirFiles(data)
         Catch ex As Exception
             Results("error") = If(TypeOf ex Is TargetInvocationException, ex.InnerException, ex).ToString()
-            ' what is left open (a modal dialog keeps the host from closing)
-            Try
-                UI(Sub()
-                       For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(o) o IsNot MainForm).ToList()
-                           f.Close()
-                       Next
-                   End Sub)
-            Catch
-            End Try
+            CloseLeftOpen()
         End Try
         File.WriteAllLines(result, Results.Select(Function(kv) kv.Key & vbTab & kv.Value.Replace(vbCrLf, "\n").Replace(vbLf, "\n")))
         ' the user closes the host window
