@@ -148,15 +148,7 @@ Public Class WeatherTests
     <Fact>
     Public Sub AirFilesFromTextFiles()
         Dim data As String() = NewProject("text")
-        Dim r As Dictionary(Of String, String)
-        Try
-            r = RunHost("text", data)
-        Catch ex As TimeoutException
-            ' Mono's window thread now and then stops taking the driver's calls at the modal view, and the host
-            ' never closes: a second project is tried once
-            data = NewProject("text-again")
-            r = RunHost("text", data)
-        End Try
+        Dim r As Dictionary(Of String, String) = RunHost("text", data)
         Assert.Equal("Generated 2 AirFiles", r("messages"))
         Assert.Equal("WeatherFile :   " & AirFiles(0) & " 3", r("view"))
         Dim weather As String = Path.Combine(Path.GetDirectoryName(data(0)), "Weather")
@@ -239,10 +231,17 @@ Public Class WeatherTests
         si.EnvironmentVariables("MONO_IOMAP") = "all"
         si.EnvironmentVariables("WEATHER_DRIVER") = scenario & vbTab & result & vbTab & String.Join(vbTab, data)
         Using host As Process = Process.Start(si)
-            If Not host.WaitForExit(2 * Timeout) Then
-                host.Kill()
-                Throw New TimeoutException("the host did not close (a step or dialog hung)")
-            End If
+            ' The driver writes its results, then closes the host window. Mono now and then drops the quit message
+            ' of the closed main window (it is read after the window is gone) and the host runs on without a
+            ' window: a host that has written its results is given ten seconds to exit, then stopped.
+            Dim sw As Stopwatch = Stopwatch.StartNew()
+            Do Until host.WaitForExit(500) OrElse File.Exists(result)
+                If sw.ElapsedMilliseconds > 2 * Timeout Then
+                    host.Kill()
+                    Throw New TimeoutException("the host did not close (a step or dialog hung)")
+                End If
+            Loop
+            If Not host.WaitForExit(10000) Then host.Kill()
         End Using
         Dim r As Dictionary(Of String, String) = File.ReadAllLines(result).ToDictionary(Function(l) l.Substring(0, l.IndexOf(vbTab)), Function(l) l.Substring(l.IndexOf(vbTab) + 1).Replace("\n", vbLf))
         If r.ContainsKey("error") Then Throw New Xunit.Sdk.XunitException(r("error"))
