@@ -121,8 +121,9 @@ Public Class clsLOADEST
             Dim fval As Double = 0.0
             Dim wqval As Double = 0.0
             For Each dr As DataRow In LSPCTable.Rows
-                ' The observed column sits just before its model column (CreateWQMapping).
-                If Not String.IsNullOrEmpty(dr(LSPCTable.Columns.IndexOf(ModelVar) - 1).ToString) Then
+                ' The observed column sits just before its model column (CreateWQMapping). A day
+                ' without gage flow is left out.
+                If Not String.IsNullOrEmpty(dr(LSPCTable.Columns.IndexOf(ModelVar) - 1).ToString) AndAlso Not String.IsNullOrEmpty(dr("USGSFlow").ToString) Then
                     thisdate = dr("Date")
                     yr = thisdate.Year.ToString("0000")
                     mn = thisdate.Month.ToString("00")

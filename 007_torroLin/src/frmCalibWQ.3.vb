@@ -277,12 +277,13 @@ Partial Public Class frmCalibWQ
             Next
 
             Dim outval As String = ""
-            USGSdlyQ.TryGetValue(dat, outval)
-
-            Dim dbFlow As Double = Convert.ToDouble(outval)
-            newRow("USGSFlow") = dbFlow.ToString("0.000")
-            Dim dbProb As Double = GetUSGSFlowProb(USGSdlyQ, dbFlow)
-            newRow("USGSQProb") = dbProb.ToString("0.000")
+            ' A sample day without gage flow keeps its row with flow and percentile blank.
+            If USGSdlyQ.TryGetValue(dat, outval) Then
+                Dim dbFlow As Double = Convert.ToDouble(outval)
+                newRow("USGSFlow") = dbFlow.ToString("0.000")
+                Dim dbProb As Double = GetUSGSFlowProb(USGSdlyQ, dbFlow)
+                newRow("USGSQProb") = dbProb.ToString("0.000")
+            End If
             tblObsWQFlow.Rows.Add(newRow)
             newRow = Nothing
         Next

@@ -33,9 +33,9 @@ Partial Public Class frmCalibWQ
             For Each pWQ As KeyValuePair(Of String, String) In dictWQMap
                 modelO = pWQ.Key
                 obsO = pWQ.Value
-                ' Only the observed cell decides whether loads are computed for this constituent.
-                ' A blank observed value leaves both cells blank.
-                If Not String.IsNullOrEmpty(tRow.Item(obsO).ToString.Trim()) Then
+                ' Loads are computed for this constituent where it was observed on a day with gage
+                ' flow. A blank observed value or gage flow leaves both cells blank.
+                If Not String.IsNullOrEmpty(tRow.Item(obsO).ToString.Trim()) AndAlso Not String.IsNullOrEmpty(tRow.Item("USGSFlow").ToString) Then
                     modelL = tRow.Item(obsO)              'WQ observed, variable name
                     obsL = tRow.Item(modelO)             'WQ lspc output, variable name
                     ' Simulated load is simulated concentration times LSPCFlow times 5.3866. For
@@ -52,7 +52,7 @@ Partial Public Class frmCalibWQ
                 End If
             Next
             ' This counts mappings whose observed load is blank. A day is kept only if at least
-            ' one constituent was observed.
+            ' one observed load was computed.
             Dim iCount = 0
             For Each pWQ As KeyValuePair(Of String, String) In dictWQMap
                 obsO = pWQ.Value

@@ -483,7 +483,7 @@ Partial Public Class frmCalibWQ
 
             Dim aList As New List(Of String)
             Dim tncolumns As Integer = 2 * Me.dictWQMap.Count
-            For n As Integer = 0 To Me.tblCompare.Rows.Count - 1
+            For n As Integer = 0 To Me.tblCompareLoad.Rows.Count - 1
                 aList.Add(Me.tblCompareLoad.Rows(n).Item(0).ToString) 'date
                 aList.Add(Me.tblCompareLoad.Rows(n).Item(1).ToString) 'USGS Q, cfs
                 aList.Add(Me.tblCompareLoad.Rows(n).Item(2).ToString) 'LSPC Q, cfs

@@ -17,6 +17,8 @@ Public Class WQCalibTests
 
     Const Timeout As Integer = 60000
     Const Ratio As Double = 2.0
+    ''' <summary>A sample day that the gage record lacks.</summary>
+    Private Shared ReadOnly Gap As Date = New Date(2005, 3, 9)
     Private Shared ReadOnly Inv As CultureInfo = CultureInfo.InvariantCulture
     Private ReadOnly fx As HostFixture
 
@@ -32,7 +34,8 @@ Public Class WQCalibTests
     ''' <summary>
     ''' Writes a one-subbasin model input and weather file for 2005, runs the engine stand-in on them, and writes
     ''' the observed samples (station S1 every 9th day to October, one day with two samples, a station S2 row
-    ''' and a sample before the run) and the gage flows (up to November: twice the modelled flow, varied).
+    ''' and a sample before the run) and the gage flows (up to November but for the day Gap: twice the modelled
+    ''' flow, varied).
     ''' </summary>
     Private Function MakeRun(name As String, ByRef model As SortedDictionary(Of Date, ModelDay), ByRef gage As SortedDictionary(Of Date, Double)) As String()
         Dim dir As String = Path.Combine(fx.Data, name)
@@ -77,7 +80,7 @@ Public Class WQCalibTests
             Dim d As Date = New Date(2005, 1, 1).AddDays(i)
             Dim q As Double = If(model.ContainsKey(d), model(d).RO, 3.0) * Ratio * (1 + 0.15 * Math.Sin(i * 1.7))
             gage(d) = Math.Round(q, 3)
-            flow.Add(d.ToString("M/d/yyyy", Inv) & "," & gage(d).ToString(Inv))
+            If d <> Gap Then flow.Add(d.ToString("M/d/yyyy", Inv) & "," & gage(d).ToString(Inv))
         Next
         Directory.CreateDirectory(Path.Combine(dir, "LSPC"))
         File.WriteAllText(Path.Combine(dir, "LSPC", "gage.txt"), String.Join(vbLf, flow))
@@ -132,7 +135,7 @@ Public Class WQCalibTests
         Assert.Equal(samples, conc.Select(Function(r) Dt(r("Date"))).ToList())
         For Each r In conc
             Dim d As Date = Dt(r("Date"))
-            Near(gage(d) / Ratio, r("USGSFlow"), 0.006)
+            If d = Gap Then Assert.Equal("", r("USGSFlow")) Else Near(gage(d) / Ratio, r("USGSFlow"), 0.006)
             Near(model(d).RO, r("LSPCFlow"), 0.006)
             Near(model(d).Conc1, r("CONC1"), 0.0006)
             Near(model(d).Conc3, r("CONC3"), 0.0006)
@@ -142,12 +145,18 @@ Public Class WQCalibTests
         ' two samples on one day are averaged
         Near(1.5, conc.Single(Function(r) Dt(r("Date")) = New Date(2005, 2, 10))("CBOD"), 0.0001)
 
-        ' loads: concentration x flow x 5.3866 (observed with the gage flow, modelled with the model's)
+        ' the day without gage flow has no flow percentile
+        Dim gapFlow = Table(domain, "obsflow").Single(Function(r) Dt(r("Date")) = Gap)
+        Assert.Equal("", gapFlow("USGSFlow") & gapFlow("USGSQProb"))
+
+        ' loads: concentration x flow x 5.3866 (observed with the gage flow, modelled with the model's); none on
+        ' the day without gage flow
         Dim loads = Table(domain, "load")
-        Assert.Equal(conc.Count, loads.Count)
-        For i As Integer = 0 To conc.Count - 1
-            Near(Num(conc(i)("CBOD")) * Num(conc(i)("USGSFlow")) * 5.3866, loads(i)("CBOD"), 0.051)
-            Near(Num(conc(i)("CONC1")) * Num(conc(i)("LSPCFlow")) * 5.3866, loads(i)("CONC1"), 0.051)
+        Dim flowed = conc.Where(Function(r) Dt(r("Date")) <> Gap).ToList()
+        Assert.Equal(flowed.Count, loads.Count)
+        For i As Integer = 0 To flowed.Count - 1
+            Near(Num(flowed(i)("CBOD")) * Num(flowed(i)("USGSFlow")) * 5.3866, loads(i)("CBOD"), 0.051)
+            Near(Num(flowed(i)("CONC1")) * Num(flowed(i)("LSPCFlow")) * 5.3866, loads(i)("CONC1"), 0.051)
         Next
 
         ' statistics: count and mean of the observed values, blanks left out
@@ -158,13 +167,23 @@ Public Class WQCalibTests
         Near(Math.Exp(conc.Average(Function(r) Math.Log(Num(r("CBOD"))))), stats.Single(Function(r) r("Statistics") = "GeoMean")("CBOD"), 0.0006)
 
         ' the charts hold one variable's curves (observed, simulated or 1:1), also after another variable was picked
-        Assert.Equal({"zgvWQP 2 33", "zgvWQP1 2 33", "zgvWQP2 2 33", "zgvWQPLoad 2 33", "zgvWQPLoad1 2 33", "zgvWQPLoad2 2 33", "zgvWQP1 2 27"},
+        Assert.Equal({"zgvWQP 2 33", "zgvWQP1 2 33", "zgvWQP2 2 33", "zgvWQPLoad 2 32", "zgvWQPLoad1 2 32", "zgvWQPLoad2 2 32", "zgvWQP1 2 27"},
                      CType(domain.GetData("charts"), String()))
 
         ' the report beside the model output, with the sample tables and the statistics
         Dim report As String = File.ReadAllText(Path.Combine(Path.GetDirectoryName(files(0)), "out", "CalibReports", "WQBasin101-BaseRun.htm"))
         For Each caption In {"Concentration Model Summary", "Concentration Summary Statistics", "Load Model Summary", "GeoMean"}
             Assert.Contains(caption, report)
+        Next
+        ' its load table holds the load grid's rows
+        Dim loadTable As String = report.Substring(report.IndexOf("Load Model Summary"))
+        loadTable = loadTable.Substring(0, loadTable.IndexOf("</table>"))
+        Dim rows = Text.RegularExpressions.Regex.Matches(loadTable, "<tr>(.*?)</tr>").Cast(Of Text.RegularExpressions.Match).Skip(1).Select(
+            Function(m) Text.RegularExpressions.Regex.Matches(m.Groups(1).Value, "<td[^>]*>(.*?)</td>").Cast(Of Text.RegularExpressions.Match).Select(Function(c) c.Groups(1).Value).ToList()).ToList()
+        Assert.Equal(loads.Count, rows.Count)
+        For i As Integer = 0 To loads.Count - 1
+            Assert.Equal(Dt(loads(i)("Date")), Dt(rows(i)(0)))
+            Assert.Equal(loads(i).Values.Skip(1), rows(i).Skip(1))
         Next
     End Sub
 
@@ -176,8 +195,8 @@ Public Class WQCalibTests
         Dim dir As String = Path.Combine(Path.GetDirectoryName(files(0)), "out", "loadest")
 
         ' the files of the last run (CONC3): the calibration file holds the observed TP with the gage flow,
-        ' not the model's CONC3
-        Dim conc = Table(domain, "conc")
+        ' not the model's CONC3, and leaves out the day without gage flow
+        Dim conc = Table(domain, "conc").Where(Function(r) Dt(r("Date")) <> Gap).ToList()
         Dim calib As List(Of String()) = File.ReadAllLines(Path.Combine(dir, "LEcalib.inp")).Where(Function(l) Not l.StartsWith("#")).Select(Function(l) l.Split(ControlChars.Tab)).ToList()
         Assert.Equal(conc.Count, calib.Count)
         For i As Integer = 0 To conc.Count - 1
@@ -186,13 +205,13 @@ Public Class WQCalibTests
             Near(Num(conc(i)("TP")), calib(i)(3), 0.0001)
         Next
 
-        ' every model day: the model's load, and LOADEST's estimate wherever the gage has a flow (to Nov 30)
+        ' every model day: the model's load, and LOADEST's estimate wherever the gage has a flow (to Nov 30 but Gap)
         Dim le = Table(domain, "loadest")
         Assert.Equal(365, le.Count)
         For Each r In le
             Dim d As Date = Dt(r("Date"))
             Near(model(d).RO * model(d).Conc1 * 5.3866, r("POQUAL1"), 0.1 + 0.003 * model(d).RO * model(d).Conc1 * 5.3866)
-            Assert.Equal(d <= New Date(2005, 11, 30), r("POQUAL1_LE") <> "")
+            Assert.Equal(d <= New Date(2005, 11, 30) AndAlso d <> Gap, r("POQUAL1_LE") <> "")
         Next
         ' the regression follows the samples: on sample days its estimate is near the observed load (but on
         ' the day of two samples, whose mean the test set apart from the rest)
@@ -203,8 +222,8 @@ Public Class WQCalibTests
         Next
         Dim stats = Table(domain, "lestats")
         Assert.Equal("365", stats(0)("POQUAL1"))
-        Assert.Equal("334", stats(0)("POQUAL1_LE"))
-        Assert.Equal({"zgvScat 2 334", "zgvLDC 2 334"}, CType(domain.GetData("lecharts"), String()))
+        Assert.Equal("333", stats(0)("POQUAL1_LE"))
+        Assert.Equal({"zgvScat 2 333", "zgvLDC 2 333"}, CType(domain.GetData("lecharts"), String()))
     End Sub
 
     ' ---- the host and its driver (run in the host's domain)
@@ -277,6 +296,7 @@ Public Class WQCalibTests
         Later(Sub() menu.Items("mnuAnalysis").PerformClick())
         WaitDone(Function() tabs.TabPages.ContainsKey("tabPageLoadStat"), "the analysis")
         SendGrid(frm, "dgvConc", "conc")
+        SendGrid(frm, "dgvObsWQ", "obsflow")
         SendGrid(frm, "dgvLoad", "load")
         SendGrid(frm, "dgvWQstats", "stats")
         Dim charts As New List(Of String)
