@@ -1,6 +1,7 @@
 Imports System.Globalization
 Imports System.IO
 Imports System.Reflection
+Imports System.Text.RegularExpressions
 Imports System.Threading
 Imports Xunit
 
@@ -178,8 +179,8 @@ Public Class WQCalibTests
         ' its load table holds the load grid's rows
         Dim loadTable As String = report.Substring(report.IndexOf("Load Model Summary"))
         loadTable = loadTable.Substring(0, loadTable.IndexOf("</table>"))
-        Dim rows = Text.RegularExpressions.Regex.Matches(loadTable, "<tr>(.*?)</tr>").Cast(Of Text.RegularExpressions.Match).Skip(1).Select(
-            Function(m) Text.RegularExpressions.Regex.Matches(m.Groups(1).Value, "<td[^>]*>(.*?)</td>").Cast(Of Text.RegularExpressions.Match).Select(Function(c) c.Groups(1).Value).ToList()).ToList()
+        Dim rows = Regex.Matches(loadTable, "<tr>(.*?)</tr>").Cast(Of Match).Skip(1).Select(
+            Function(m) Regex.Matches(m.Groups(1).Value, "<td[^>]*>(.*?)</td>").Cast(Of Match).Select(Function(c) c.Groups(1).Value).ToList()).ToList()
         Assert.Equal(loads.Count, rows.Count)
         For i As Integer = 0 To loads.Count - 1
             Assert.Equal(Dt(loads(i)("Date")), Dt(rows(i)(0)))
