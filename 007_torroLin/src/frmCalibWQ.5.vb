@@ -46,7 +46,12 @@ Partial Public Class frmCalibWQ
             cboBasins.SelectedIndex = 0
 
             ' The pickers are then limited to the run period, so no date outside the simulation
-            ' can be chosen.
+            ' can be chosen; their limits are widened first, as the last input's period may not
+            ' hold this one's.
+            For Each dtp As DateTimePicker In {begDateLSPC, endDateLSPC}
+                dtp.MinDate = DateTimePicker.MinimumDateTime
+                dtp.MaxDate = DateTimePicker.MaximumDateTime
+            Next
             begDateLSPC.Value = LSPCBegDate
             endDateLSPC.Value = LSPCEndDate
 

@@ -128,7 +128,10 @@ Public Class WQCalibTests
     Public Sub AnalysisComparesObservedAndModelledConcentrationsAndLoadsAndWritesTheReport()
         Dim model As SortedDictionary(Of Date, ModelDay) = Nothing, gage As SortedDictionary(Of Date, Double) = Nothing
         Dim files() As String = MakeRun("analysis", model, gage)
-        Dim domain As AppDomain = RunHost(AddressOf StartAnalysis, files)
+        ' the input of a run that ends in June is read first, then the run's own, as when the user picks another run
+        Dim shorter As String = Path.Combine(Path.GetDirectoryName(files(0)), "june.inp")
+        File.WriteAllText(shorter, File.ReadAllText(files(0)).Replace("2005/12/31", "2005/06/30"))
+        Dim domain As AppDomain = RunHost(AddressOf StartAnalysis, files.Concat({shorter}).ToArray())
 
         ' one row per S1 sample day inside the run; the gage flow divided by the Gage:Basin ratio typed in
         Dim conc = Table(domain, "conc")
@@ -262,7 +265,7 @@ Public Class WQCalibTests
               End Sub)
     End Sub
 
-    ''' <summary>LSPC > Water Quality Calibration: model input, observed csv, flow text file, ratio, Generate Analysis.</summary>
+    ''' <summary>LSPC > Water Quality Calibration: model input(s), observed csv, flow text file, ratio, Generate Analysis.</summary>
     Private Shared Function Analysis(data As String()) As Form
         ' The host has loaded its plug-ins when it has put its note in the status line.
         Dim item As ToolStripItem = WaitFor(Function() If(Ctl(Of StatusStrip)(MainForm).Items(0).Text = "", Nothing,
@@ -281,7 +284,10 @@ Public Class WQCalibTests
                                       Next
                                       Return Nothing
                                   End Function, "the water-quality form")
-        UI(Sub() Ctl(Of TextBox)(frm, "txtInput").Text = data(0))
+        ' a shorter run's input first when one is given (data(4)), then the run's own
+        For Each inp As String In data.Skip(4).Concat({data(0)})
+            UI(Sub() Ctl(Of TextBox)(frm, "txtInput").Text = inp)
+        Next
         Later(Sub() Ctl(Of Button)(frm, "btnObsFile").PerformClick())
         AnswerFileDialog(data(1))
         WaitFor(Function() If(Ctl(Of ComboBox)(frm, "cboStation").Items.Count > 0, frm, Nothing), "the stations")
