@@ -101,7 +101,7 @@ Public Class clsNWM
             Dim NWMproc As Process = New Process
             With NWMproc.StartInfo
                 .FileName = NWMProcExe
-                .Arguments = inputFile
+                .Arguments = """" & inputFile & """"
                 .CreateNoWindow = False
             End With
             NWMproc.Start()

@@ -91,7 +91,7 @@ Public Class clsRStatsTest
             Dim RExe As String = RPath
             Dim RScriptProcess As New System.Diagnostics.Process
             RScriptProcess.StartInfo.FileName = RExe
-            RScriptProcess.StartInfo.Arguments = RScript
+            RScriptProcess.StartInfo.Arguments = """" & RScript & """"
             RScriptProcess.StartInfo.UseShellExecute = True
             RScriptProcess.StartInfo.CreateNoWindow = True
             RScriptProcess.StartInfo.ErrorDialog = True

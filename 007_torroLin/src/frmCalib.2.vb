@@ -112,7 +112,7 @@ Partial Public Class frmCalib
     End Sub
 
     Private Function CheckIfRExist() As String
-        'returns the path to R exe; eg. C:\Program Files\R\R-3.1.1\
+        'returns the path to R exe; eg. C:\Program Files\R\R-3.1.1\bin\Rscript.exe
         Dim strRPath As String = String.Empty
         Dim boolRCore As Boolean = False
 
@@ -155,8 +155,8 @@ Partial Public Class frmCalib
 
     ''' <summary>
     ''' Searches HKLM\SOFTWARE for a key whose name contains "R-core", then a child containing "R",
-    ''' then reads InstallPath from that child's first subkey. The path goes out only through the
-    ''' ByRef RPath; the return value says whether R was found.
+    ''' then reads InstallPath from that child's first subkey. Its bin\Rscript.exe goes out only through
+    ''' the ByRef RPath; the return value says whether R was found.
     ''' </summary>
     Private Function RInstalled(ByRef RPath As String) As Boolean
         Dim rInsatlled As Boolean = False
@@ -189,7 +189,7 @@ Partial Public Class frmCalib
                                 'Then read its value containing the path (InstallPath)
                                 strRPath = CStr(regFinal.GetValue("InstallPath"))
                                 Debug.WriteLine("R Path =" + strRPath)
-                                RPath = strRPath
+                                RPath = Path.Combine(strRPath, "bin", "Rscript.exe")
                                 rInsatlled = True
                                 ' Returns on the first user subkey of the matched key, so only one
                                 ' InstallPath is read even when several R versions are registered;

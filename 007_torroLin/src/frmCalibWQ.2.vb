@@ -37,7 +37,7 @@ Partial Public Class frmCalibWQ
     End Sub
 
     ''' <summary>
-    ''' Returns the R install path found in the registry, or the RScript.exe path the user picks, or
+    ''' Returns bin\Rscript.exe under the R install path found in the registry, or the RScript.exe path the user picks, or
     ''' an empty string when neither is found. It also sets isRexist and turns the NWIS option and
     ''' gage box on or off to match.
     ''' </summary>
@@ -78,7 +78,7 @@ Partial Public Class frmCalibWQ
     End Function
 
     ''' <summary>
-    ''' Searches HKLM\SOFTWARE for an R-core key and reads InstallPath. If none is found, it asks
+    ''' Searches HKLM\SOFTWARE for an R-core key and reads InstallPath, whose bin\Rscript.exe it hands on. If none is found, it asks
     ''' the user to locate RScript.exe. RPath is written only on success.
     ''' </summary>
     Private Function RInstalled(ByRef RPath As String) As Boolean
@@ -117,11 +117,11 @@ Partial Public Class frmCalibWQ
 
                                 Debug.WriteLine("R : user subkey =" & RCoreUser)
                                 RUser = rcoreSubkeys.OpenSubKey(RCoreUser)
-                                ' GetValue returns Nothing when InstallPath is absent, and that
-                                ' Nothing is still returned as the path with True.
+                                ' GetValue returns Nothing when InstallPath is absent; Path.Combine
+                                ' then throws into the Catch below, and R counts as not installed.
                                 Rversion = RUser.GetValue("InstallPath")
                                 Debug.WriteLine("R Path =" & Rversion)
-                                RPath = Rversion
+                                RPath = Path.Combine(Rversion, "bin", "Rscript.exe")
                                 blnInstalled = True
                                 Return True
 

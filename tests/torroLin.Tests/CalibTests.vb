@@ -154,7 +154,7 @@ Public Class CalibTests
         Assert.Contains(">" & annual(1)("USGS, cfs") & "<", html)
     End Sub
 
-    ' ---- the NWIS route: the R script run by the R program the user located, with the R stand-in packages
+    ' ---- the NWIS route: the R script run by the R program that R's registry entry names, with the R stand-in packages
     <Fact>
     Public Sub NwisGageIsReadThroughR()
         Dim dir As String = Path.Combine(fx.Data, "calibnwis")
@@ -174,8 +174,24 @@ Public Class CalibTests
         Next
         File.WriteAllLines(Path.Combine(nwis, site & ".csv"), lines)
         Environment.SetEnvironmentVariable("NWIS_DATA_DIR", nwis)
+        ' R's installer's entry, HKLM\SOFTWARE\R-core\R\<version> with InstallPath, whose bin holds Rscript.exe (here
+        ' Debian's Rscript). Mono keeps HKLM in folders under MONO_REGISTRY_PATH and opens a key by its name in lower
+        ' case, so each key also stands under that name.
+        Dim rHome As String = Path.Combine(dir, "R 4.2.2"), software As String = Path.Combine(dir, "registry", "LocalMachine", "software")
+        Directory.CreateDirectory(Path.Combine(rHome, "bin"))
+        Directory.CreateDirectory(Path.Combine(software, "R-core", "R", "4.2.2"))
+        File.WriteAllText(Path.Combine(software, "R-core", "R", "4.2.2", "values.xml"),
+                          "<values><value name=""InstallPath"" type=""string"">" & Security.SecurityElement.Escape(rHome) & "</value></values>")
+        Dim links As String = "ln -s /usr/bin/Rscript 'R 4.2.2/bin/Rscript.exe'; ln -s R-core registry/LocalMachine/software/r-core; ln -s R registry/LocalMachine/software/R-core/r"
+        Process.Start(New ProcessStartInfo("sh", "-c """ & links & """") With {.WorkingDirectory = dir, .UseShellExecute = False}).WaitForExit()
 
-        Dim domain As AppDomain = fx.RunHost(AddressOf StartCalib, 4 * Timeout, {"nwis", Path.Combine(dir, "model.inp"), site, "1", "n1"})
+        Dim domain As AppDomain
+        Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Path.Combine(dir, "registry"))
+        Try
+            domain = fx.RunHost(AddressOf StartCalib, 4 * Timeout, {"nwis", Path.Combine(dir, "model.inp"), site, "1", "n1"})
+        Finally
+            Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Nothing)
+        End Try
 
         Dim script As String = File.ReadAllText(Path.Combine(fx.OutDir, "Plugins", "LSPC", "tsproc", "nwis.R"))
         Assert.Contains("readNWISdv('" & site & "','00060','2005-01-01','')", script)
@@ -199,13 +215,13 @@ Public Class CalibTests
     End Sub
 
     ''' <summary>
-    ''' LSPC > Hydrology Calibration (R located as /usr/bin/Rscript); the model input, run id, ratio, the land-use
-    ''' and stream summaries, the source (data: "text" + gage file, or "nwis" + site), then Generate.
+    ''' LSPC > Hydrology Calibration (R located as /usr/bin/Rscript, or for NWIS found in the registry); the model input,
+    ''' run id, ratio, the land-use and stream summaries, the source (data: "text" + gage file, or "nwis" + site), then Generate.
     ''' </summary>
     Private Shared Sub Calib(data As String())
         Dim lspc As ToolStripMenuItem = UI(Function() CType(MainForm.MainMenuStrip.Items("mnuLSPC"), ToolStripMenuItem))
         Later(Sub() lspc.DropDownItems("mnuLSPCCalib").PerformClick())
-        AnswerFileDialog("/usr/bin/Rscript")
+        If data(0) <> "nwis" Then AnswerFileDialog("/usr/bin/Rscript")
         Dim frm As Form = WaitFor(Function() Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.GetType().Name = "frmCalib" AndAlso f.Visible), "the calibration form")
         UI(Sub()
                Member(Of TextBox)(frm, "txtInput").Text = data(1)

@@ -7,8 +7,9 @@ Imports Xunit
 ''' For all tests: a display of its own (Xvfb) with a window manager (evilwm: the project form takes its
 ''' project folder in Form.Activated, which Mono raises only when a window manager activates the window),
 ''' the test data (a UTM subbasin, reach and cataloging-unit layer, a weather database with two stations
-''' and a pre-processed GIS file), and Plugins/ beside the tests pointing at out/Plugins/, where the host
-''' looks for its plug-ins.
+''' and a pre-processed GIS file), and the host installed as a copy of out/ in a folder whose name has a space
+''' (as under "Program Files"), with Plugins/ beside the tests pointing at its Plugins/, where the host looks
+''' for its plug-ins.
 ''' </summary>
 Public Class HostFixture
     Implements IDisposable
@@ -21,10 +22,13 @@ Public Class HostFixture
         Do Until File.Exists(Path.Combine(dir, "out", "MapWindow.exe"))
             dir = Path.GetDirectoryName(dir.TrimEnd("/"c))
         Loop
-        OutDir = Path.Combine(dir, "out")
+        ' a copy, not a link: Mono resolves a link in the entry assembly's location, where the plug-in finds its programs
+        OutDir = Path.Combine(Data, "lspc copy", "out")
+        Directory.CreateDirectory(Path.GetDirectoryName(OutDir))
+        Run("cp", "-r """ & Path.Combine(dir, "out") & """ """ & OutDir & """").WaitForExit()
 
         Dim plugins As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Plugins")
-        If Not Directory.Exists(plugins) Then Run("ln", "-s """ & Path.Combine(OutDir, "Plugins") & """ """ & plugins & """").WaitForExit()
+        Run("ln", "-sfn """ & Path.Combine(OutDir, "Plugins") & """ """ & plugins & """").WaitForExit()
 
         ' Xvfb ends by itself when its last client has gone: the host's windows stay connected to it until this
         ' process ends.

@@ -197,12 +197,13 @@ Public Class WeatherTests
 
     ''' <summary>
     ''' Runs the host program as a process of its own (the plug-in finds its programs beside the running program,
-    ''' Application.StartupPath) in an install folder made of links into out/: the host, its libraries,
-    ''' Plugins/LSPC, WeatherProc when the writer is installed, and the driver plug-in (WeatherDriver, in this
-    ''' test assembly), which clicks through the scenario as a user would and writes what it saw to a file.
+    ''' Application.StartupPath) in an install folder beside the host's copy of out/ (under a name with a space),
+    ''' made of links into it: the host, its libraries, Plugins/LSPC, WeatherProc when the writer is installed, and
+    ''' the driver plug-in (WeatherDriver, in this test assembly), which clicks through the scenario as a user would
+    ''' and writes what it saw to a file.
     ''' </summary>
     Private Function RunHost(scenario As String, data As String(), Optional withWriter As Boolean = True) As Dictionary(Of String, String)
-        Dim install As String = Path.Combine(fx.Data, "install-" & scenario & "-" & Guid.NewGuid().ToString("N").Substring(0, 6))
+        Dim install As String = Path.Combine(Path.GetDirectoryName(fx.OutDir), "install-" & scenario & "-" & Guid.NewGuid().ToString("N").Substring(0, 6))
         Dim plugin As String = Path.Combine(install, "Plugins", "LSPC"), driver As String = Path.Combine(install, "Plugins", "WeatherDriver")
         Directory.CreateDirectory(plugin)
         Directory.CreateDirectory(driver)
