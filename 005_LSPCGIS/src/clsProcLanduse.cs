@@ -385,9 +385,9 @@ namespace LSPCGIS
             // on its fields
             //
 
-            for (int row = startRow; row < numRows; row++)
+            for (int row = startRow; row <= numRows; row++)
             {
-                for (int column = startColumn; column < numColumns; column++)
+                for (int column = startColumn; column <= numColumns; column++)
                 {
                     //
                     // We need to check for sentinel values on the bottom limit,
@@ -521,9 +521,9 @@ namespace LSPCGIS
 
             double sum = 0;
             int n = 0;
-            for (int row = startRow; row < numRows; row++)
+            for (int row = startRow; row <= numRows; row++)
             {
-                for (int column = startColumn; column < numColumns; column++)
+                for (int column = startColumn; column <= numColumns; column++)
                 {
                     double val = rElev.Value[row, column];
                     // Only cells above the no-data value are averaged, so this assumes no-data is
@@ -586,9 +586,9 @@ namespace LSPCGIS
             // on its fields
             //
 
-            for (int row = startRow; row < numRows; row++)
+            for (int row = startRow; row <= numRows; row++)
             {
-                for (int column = startColumn; column < numColumns; column++)
+                for (int column = startColumn; column <= numColumns; column++)
                 {
                     //
                     // We need to check for sentinel values on the bottom limit,
@@ -898,9 +898,9 @@ namespace LSPCGIS
 
             double nodata = lulc.NoDataValue;
 
-            for (int row = startRow; row < numRows; row++)
+            for (int row = startRow; row <= numRows; row++)
             {
-                for (int column = startColumn; column < numColumns; column++)
+                for (int column = startColumn; column <= numColumns; column++)
                 {
                     // Every positive code is counted here, with no upper limit, unlike
                     // TabulateLandUse. Cells are attributed to the subbasin that contains the

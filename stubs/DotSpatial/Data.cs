@@ -3,9 +3,8 @@
 // geometry is NetTopologySuite's, and rasters are single-band GeoTIFFs read and written through
 // BitMiracle.LibTiff.NET.
 //
-// Raster bounds: StartRow = StartColumn = 0, and EndRow and EndColumn are EXCLUSIVE, one past the
-// last index: EndRow = NumRows, EndColumn = NumColumns. The callers' loops
-// `for (row = StartRow; row < EndRow; row++)` therefore count every cell.
+// Raster bounds: StartRow = StartColumn = 0, and EndRow and EndColumn are the indices of the last
+// row and column, as in DotSpatial: EndRow = NumRows - 1, EndColumn = NumColumns - 1.
 //
 // NoData: NoDataValue is the GeoTIFF's GDAL_NODATA tag, or Raster.DefaultNoData (float.MinValue)
 // when the file has none. Clipped rasters (DotSpatial.Analysis.ClipRaster) always use DefaultNoData.
@@ -195,9 +194,9 @@ namespace DotSpatial.Data
         }
 
         public int StartRow { get { return 0; } }
-        public int EndRow { get { return NumRows; } }
+        public int EndRow { get { return NumRows - 1; } }
         public int StartColumn { get { return 0; } }
-        public int EndColumn { get { return NumColumns; } }
+        public int EndColumn { get { return NumColumns - 1; } }
         public int NumRows { get { return Data.GetLength(0); } }
         public int NumColumns { get { return Data.GetLength(1); } }
         public double CellWidth { get; private set; }
