@@ -60,9 +60,9 @@ namespace LSPCnwmClient
             int nYears = (endYr - startYr) + 1;
 
             int crYear = startYr;
-            // One request per calendar year. Every year except the last runs from 1 Jan to 31 Dec,
-            // and the last runs from 1 Jan to EndDate. A single-year range uses BegDate and
-            // EndDate as given.
+            // One request per calendar year. The first year starts at BegDate and every later year
+            // at 1 Jan; every year except the last ends on 31 Dec, and the last ends at EndDate.
+            // A single-year range uses BegDate and EndDate as given.
             for (int i = 1; i <= nYears; i++)
             {
                 if (nYears == 1)
@@ -72,7 +72,7 @@ namespace LSPCnwmClient
                 }
                 else if (i < nYears)
                 {
-                    subBegDate = new System.DateTime(crYear, 1, 1, 0, 0, 0);
+                    subBegDate = (i == 1) ? this.BegDate : new System.DateTime(crYear, 1, 1, 0, 0, 0);
                     if (timeres.Contains("hourly"))
                         subEndDate = new System.DateTime(crYear, 12, 31, 23, 0, 0);
                     else
@@ -229,8 +229,11 @@ namespace LSPCnwmClient
             DateTime dt = FlowData.Keys.First();
             day = dt.Day;
             year = dt.Year;
-            sum += Convert.ToDouble(FlowData.Values.First());
-            n++;
+            if (Convert.ToDouble(FlowData.Values.First()) > -9999)
+            {
+                sum += Convert.ToDouble(FlowData.Values.First());
+                n++;
+            }
 
             for (int ndx = 1; ndx < FlowData.Count; ndx++)
             {
@@ -240,18 +243,22 @@ namespace LSPCnwmClient
                 
                 if (crntday.Equals(day))
                 {
-                    sum = sum + Convert.ToDouble(FlowData.Values.ElementAt(ndx));
-                    n += 1;
+                    double v = Convert.ToDouble(FlowData.Values.ElementAt(ndx));
+                    if (v > -9999)
+                    {
+                        sum = sum + v;
+                        n += 1;
+                    }
                 }
                 else
                 {
-                    sum = sum / n;
                     DateTime dkey = new DateTime(dt.Year, dt.Month, dt.Day, 0, 0, 0);
                     if (!Qdly.ContainsKey(dkey))
-                        Qdly.Add(dkey, sum.ToString("0.000"));
+                        Qdly.Add(dkey, n > 0 ? (sum / n).ToString("0.000") : "-9999");
                     
-                    sum = Convert.ToDouble(FlowData.Values.ElementAt(ndx));
-                    n = 1;
+                    double v = Convert.ToDouble(FlowData.Values.ElementAt(ndx));
+                    sum = v > -9999 ? v : 0.0;
+                    n = v > -9999 ? 1 : 0;
                 }
                 if (!crntYr.Equals(year))
                     UpdateStatus("Aggregating hourly to daily flow for " + crntYr.ToString() + " ...");
@@ -259,8 +266,8 @@ namespace LSPCnwmClient
                 day = crntday;
                 year = crntYr;
             }
-            // n is at least 1 here, so the day still being summed when the loop ends is always
-            // written.
+            // The day still being summed when the loop ends is always written, as -9999 when
+            // none of its hours held a valid value.
             if (n > 0)
             {
                 sum = sum / n;
@@ -268,6 +275,8 @@ namespace LSPCnwmClient
                 if (!Qdly.ContainsKey(lastKey))
                     Qdly.Add(lastKey, sum.ToString("0.000"));
             }
+            else if (!Qdly.ContainsKey(new DateTime(dt.Year, dt.Month, dt.Day, 0, 0, 0)))
+                Qdly.Add(new DateTime(dt.Year, dt.Month, dt.Day, 0, 0, 0), "-9999");
 
             // This uses the same name the constructor builds for daily runs, so an hourly run
             // leaves both an hly and a dly file in the cache.
