@@ -14,7 +14,7 @@ namespace LSPCnwmClient.Tests
     /// <summary>
     /// Starts, for all tests: a display of its own (Xvfb) with a window manager (evilwm: the client
     /// works in Form.Activated, which Mono raises only when a window manager activates the window),
-    /// and the service stand-in on a free loopback port, serving two years of hourly flows for reach 123.
+    /// and the service stand-in on a free loopback port, serving two years of hourly flows for reaches 123 and 124.
     /// </summary>
     public class ServiceFixture : IDisposable
     {
@@ -34,12 +34,14 @@ namespace LSPCnwmClient.Tests
 
             string flows = Path.Combine(Root, "flows");
             Directory.CreateDirectory(flows);
-            using (StreamWriter w = new StreamWriter(Path.Combine(flows, "123.csv")))
-            {
-                w.WriteLine("time,flow_cms");
-                for (DateTime t = new DateTime(2000, 1, 1); t.Year < 2002; t = t.AddHours(1))
-                    w.WriteLine(t.ToString("yyyy-MM-dd HH:mm", CultureInfo.InvariantCulture) + "," + Flow(t).ToString(CultureInfo.InvariantCulture));
-            }
+            foreach (string reach in new[] { "123", "124" })
+                using (StreamWriter w = new StreamWriter(Path.Combine(flows, reach + ".csv")))
+                {
+                    w.WriteLine("time,flow_cms");
+                    for (DateTime t = new DateTime(2000, 1, 1); t.Year < 2002; t = t.AddHours(1))
+                        w.WriteLine(t.ToString("yyyy-MM-dd HH:mm", CultureInfo.InvariantCulture) + "," + (reach == "124" && Missing(t)
+                            ? "-9999" : Flow(t).ToString(CultureInfo.InvariantCulture)));
+                }
 
             Process xvfb = Start("Xvfb", "-displayfd 1 -screen 0 1024x768x24 -nolisten tcp");
             Display = ":" + xvfb.StandardOutput.ReadLine().Trim();
@@ -66,6 +68,12 @@ namespace LSPCnwmClient.Tests
         public static double Flow(DateTime t)
         {
             return Math.Round(1 + t.Hour * 0.1 + t.DayOfYear * 0.01, 3);
+        }
+
+        /// <summary>The hours that reach 124 serves as -9999: the morning of 1 Dec 2000 and all of 2 Dec.</summary>
+        public static bool Missing(DateTime t)
+        {
+            return t.Date == new DateTime(2000, 12, 2) || (t.Date == new DateTime(2000, 12, 1) && t.Hour < 12);
         }
 
         public int Requests { get { return Thread.VolatileRead(ref requests); } }
@@ -174,6 +182,24 @@ namespace LSPCnwmClient.Tests
             // one day against the served flows: local 1 July is 05:00 on 1 July to 04:00 on 2 July in the flow file
             double july1 = Enumerable.Range(5, 24).Average(i => ServiceFixture.Flow(new DateTime(2000, 7, 1).AddHours(i))) * CmsToCfs;
             Assert.True(Math.Abs(july1 - dly[new DateTime(2000, 7, 1)]) < 0.001);
+        }
+
+        [Fact]
+        public void HourlyRequestFromMidYear_StartsAtBegDateAndLeavesMissingHoursOutOfDailyMeans()
+        {
+            DateTime beg = new DateTime(2000, 11, 1), end = new DateTime(2001, 1, 31);
+            string ini = Install("gaps", "124", beg, end, "hourly", "0");
+
+            Assert.Equal(0, RunClient(ini));
+
+            string nwm = Path.GetDirectoryName(ini);
+            var hly = ReadCache(Path.Combine(nwm, "RCH124." + beg.ToOADate() + "." + end.ToOADate() + "hly.txt"));
+            var dly = ReadCache(Path.Combine(nwm, "RCH124." + beg.ToOADate() + "." + end.ToOADate() + "dly.txt"));
+            Assert.Equal(beg, hly.Keys.First());
+            Assert.Equal(beg, dly.Keys.First());
+            double afternoon = Enumerable.Range(12, 12).Average(i => ServiceFixture.Flow(new DateTime(2000, 12, 1).AddHours(i))) * CmsToCfs;
+            Assert.True(Math.Abs(afternoon - dly[new DateTime(2000, 12, 1)]) < 0.001);
+            Assert.Equal(-9999, dly[new DateTime(2000, 12, 2)]);
         }
 
         [Fact]
