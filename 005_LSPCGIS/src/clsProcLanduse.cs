@@ -358,9 +358,9 @@ namespace LSPCGIS
             IRaster rimpl = Raster.Open(impfile.Trim());
 
             int startRow = rland.StartRow;
-            int numRows = rland.EndRow;
+            int endRow = rland.EndRow;
             int startColumn = rland.StartColumn;
-            int numColumns = rland.EndColumn;
+            int endColumn = rland.EndColumn;
 
             
             string basinName = fs.RecordNumber.ToString();
@@ -385,9 +385,9 @@ namespace LSPCGIS
             // on its fields
             //
 
-            for (int row = startRow; row <= numRows; row++)
+            for (int row = startRow; row <= endRow; row++)
             {
-                for (int column = startColumn; column <= numColumns; column++)
+                for (int column = startColumn; column <= endColumn; column++)
                 {
                     //
                     // We need to check for sentinel values on the bottom limit,
@@ -513,17 +513,17 @@ namespace LSPCGIS
             IRaster rElev = Raster.Open(elevfile.Trim());
 
             int startRow = rElev.StartRow;
-            int numRows = rElev.EndRow;
+            int endRow = rElev.EndRow;
             int startColumn = rElev.StartColumn;
-            int numColumns = rElev.EndColumn;
+            int endColumn = rElev.EndColumn;
 
             double nodata = rElev.NoDataValue;
 
             double sum = 0;
             int n = 0;
-            for (int row = startRow; row <= numRows; row++)
+            for (int row = startRow; row <= endRow; row++)
             {
-                for (int column = startColumn; column <= numColumns; column++)
+                for (int column = startColumn; column <= endColumn; column++)
                 {
                     double val = rElev.Value[row, column];
                     // Only cells above the no-data value are averaged, so this assumes no-data is
@@ -571,9 +571,9 @@ namespace LSPCGIS
             IRaster rsoil = Raster.Open(soilfile.Trim());
 
             int startRow = rsoil.StartRow;
-            int numRows = rsoil.EndRow;
+            int endRow = rsoil.EndRow;
             int startColumn = rsoil.StartColumn;
-            int numColumns = rsoil.EndColumn;
+            int endColumn = rsoil.EndColumn;
 
             string basinName = sub;
 
@@ -586,9 +586,9 @@ namespace LSPCGIS
             // on its fields
             //
 
-            for (int row = startRow; row <= numRows; row++)
+            for (int row = startRow; row <= endRow; row++)
             {
-                for (int column = startColumn; column <= numColumns; column++)
+                for (int column = startColumn; column <= endColumn; column++)
                 {
                     //
                     // We need to check for sentinel values on the bottom limit,
@@ -888,9 +888,9 @@ namespace LSPCGIS
         public int TabulateSinkLandUse(Feature fs, IRaster lulc, string basin)
         {
             int startRow = lulc.StartRow;
-            int numRows = lulc.EndRow;
+            int endRow = lulc.EndRow;
             int startColumn = lulc.StartColumn;
-            int numColumns = lulc.EndColumn;
+            int endColumn = lulc.EndColumn;
 
             double dx = lulc.CellWidth;
             double dy = lulc.CellHeight;
@@ -898,9 +898,9 @@ namespace LSPCGIS
 
             double nodata = lulc.NoDataValue;
 
-            for (int row = startRow; row <= numRows; row++)
+            for (int row = startRow; row <= endRow; row++)
             {
-                for (int column = startColumn; column <= numColumns; column++)
+                for (int column = startColumn; column <= endColumn; column++)
                 {
                     // Every positive code is counted here, with no upper limit, unlike
                     // TabulateLandUse. Cells are attributed to the subbasin that contains the
