@@ -1,4 +1,4 @@
-' The form layout of frmLSPCBasins (its designer files hold only the control declarations).
+' The form layout of frmLSPCBasins (its designer file holds only the control declarations).
 Partial Public Class frmLSPCBasins
     Inherits System.Windows.Forms.Form
 
