@@ -229,9 +229,10 @@ namespace LSPCnwmClient
             DateTime dt = FlowData.Keys.First();
             day = dt.Day;
             year = dt.Year;
-            if (Convert.ToDouble(FlowData.Values.First()) > -9999)
+            double first = Convert.ToDouble(FlowData.Values.First());
+            if (first > -9999)
             {
-                sum += Convert.ToDouble(FlowData.Values.First());
+                sum += first;
                 n++;
             }
 
@@ -268,15 +269,9 @@ namespace LSPCnwmClient
             }
             // The day still being summed when the loop ends is always written, as -9999 when
             // none of its hours held a valid value.
-            if (n > 0)
-            {
-                sum = sum / n;
-                DateTime lastKey = new DateTime(dt.Year, dt.Month, dt.Day, 0, 0, 0);
-                if (!Qdly.ContainsKey(lastKey))
-                    Qdly.Add(lastKey, sum.ToString("0.000"));
-            }
-            else if (!Qdly.ContainsKey(new DateTime(dt.Year, dt.Month, dt.Day, 0, 0, 0)))
-                Qdly.Add(new DateTime(dt.Year, dt.Month, dt.Day, 0, 0, 0), "-9999");
+            DateTime lastKey = new DateTime(dt.Year, dt.Month, dt.Day, 0, 0, 0);
+            if (!Qdly.ContainsKey(lastKey))
+                Qdly.Add(lastKey, n > 0 ? (sum / n).ToString("0.000") : "-9999");
 
             // This uses the same name the constructor builds for daily runs, so an hourly run
             // leaves both an hly and a dly file in the cache.
