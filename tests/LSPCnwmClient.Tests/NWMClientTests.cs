@@ -149,9 +149,9 @@ namespace LSPCnwmClient.Tests
             return d;
         }
 
-        static string CacheName(DateTime beg, DateTime end, string kind)
+        static string CacheName(DateTime beg, DateTime end, string kind, string comid = "123")
         {
-            return "RCH123." + beg.ToOADate().ToString() + "." + end.ToOADate().ToString() + kind + ".txt";
+            return "RCH" + comid + "." + beg.ToOADate().ToString() + "." + end.ToOADate().ToString() + kind + ".txt";
         }
 
         [Fact]
@@ -193,8 +193,8 @@ namespace LSPCnwmClient.Tests
             Assert.Equal(0, RunClient(ini));
 
             string nwm = Path.GetDirectoryName(ini);
-            var hly = ReadCache(Path.Combine(nwm, "RCH124." + beg.ToOADate() + "." + end.ToOADate() + "hly.txt"));
-            var dly = ReadCache(Path.Combine(nwm, "RCH124." + beg.ToOADate() + "." + end.ToOADate() + "dly.txt"));
+            var hly = ReadCache(Path.Combine(nwm, CacheName(beg, end, "hly", "124")));
+            var dly = ReadCache(Path.Combine(nwm, CacheName(beg, end, "dly", "124")));
             Assert.Equal(beg, hly.Keys.First());
             Assert.Equal(beg, dly.Keys.First());
             double afternoon = Enumerable.Range(12, 12).Average(i => ServiceFixture.Flow(new DateTime(2000, 12, 1).AddHours(i))) * CmsToCfs;
