@@ -37,9 +37,9 @@ Partial Public Class frmCalibWQ
     End Sub
 
     ''' <summary>
-    ''' Returns bin\Rscript.exe under the R install path found in the registry, or the RScript.exe path the user picks, or
-    ''' an empty string when neither is found. It also sets isRexist and turns the NWIS option and
-    ''' gage box on or off to match.
+    ''' Returns bin\Rscript.exe under the R install path found in the registry, or the RScript.exe
+    ''' path the user picks, or an empty string when neither is found. It also sets isRexist and
+    ''' turns the NWIS option and gage box on or off to match.
     ''' </summary>
     Private Function CheckIfRExist() As String
         Dim RegRPath As String = String.Empty
@@ -78,8 +78,9 @@ Partial Public Class frmCalibWQ
     End Function
 
     ''' <summary>
-    ''' Searches HKLM\SOFTWARE for an R-core key and reads InstallPath, whose bin\Rscript.exe it hands on. If none is found, it asks
-    ''' the user to locate RScript.exe. RPath is written only on success.
+    ''' Searches HKLM\SOFTWARE for an R-core key and reads InstallPath, whose bin\Rscript.exe it
+    ''' hands on. If none is found, it asks the user to locate RScript.exe. RPath is written only on
+    ''' success.
     ''' </summary>
     Private Function RInstalled(ByRef RPath As String) As Boolean
         Dim blnInstalled As Boolean = False
