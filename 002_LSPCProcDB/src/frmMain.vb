@@ -97,6 +97,7 @@ Public Class frmMain
             txtSetupFile.Text = actualFile
             LSPCSetupFile = actualFile
         Else
+            strFile.Dispose()
             Exit Sub
         End If
 
@@ -127,6 +128,7 @@ Public Class frmMain
             End If
 
         Catch ex As Exception
+            sr.Close()
             Dim msg As String = "Error reading LSPC setup file ..." & vbCrLf & vbCrLf & ex.Message & vbCrLf & ex.StackTrace
             MessageBox.Show(msg, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
 
@@ -230,6 +232,8 @@ Public Class frmMain
                     'add table records to  dictTblRecs
                     dictTblRecs.Add(TblName, Recs)
                     Recs = Nothing
+                Else
+                    tmp = sr.ReadLine()
                 End If
             Loop While Not sr.EndOfStream
 
@@ -240,6 +244,7 @@ Public Class frmMain
             sr.Dispose()
 
         Catch ex As Exception
+            sr.Close()
             Dim msg As String = "Error processing LSPC setup file ..." & vbCrLf & vbCrLf & ex.Message & vbCrLf & ex.StackTrace
             MessageBox.Show(msg, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
 
@@ -291,7 +296,9 @@ Public Class frmMain
             ofile.Close()
             ofile.Dispose()
         Catch ex As Exception
-
+            ofile.Close()
+            WriteLog("Error reading table DMR: " & ex.Message)
+            Throw
         End Try
 
         Cursor.Current = Cursors.Default
