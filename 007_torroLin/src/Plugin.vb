@@ -182,6 +182,8 @@ Friend Class clsRainfall
         Catch ex As Exception
             MessageBox.Show("Error reading " & airfile & vbCrLf & ex.Message & vbCrLf & ex.StackTrace)
         End Try
+        rainreader.Close()
+        rainreader.Dispose()
 
     End Sub
 
@@ -302,7 +304,7 @@ Public Class clsTSPROCWQ
         endDate = _endDate
         'begin tsproc interaction.  Prepare for and call tsproc
         SetupTSPROC()
-        WriteSSF()
+        If Not WriteSSF() Then Exit Sub
         RunTSPROC(ssfFile)
         RunProcess()
         Read_HydrologicIndices()
@@ -365,10 +367,10 @@ Public Class clsTSPROCWQ
                 ' current culture.
                 Dim d As Date = kvp.Key.ToShortDateString
                 If d >= begDate AndAlso d <= endDate Then
-                    ' Date and time columns come from the culture-formatted key, so the date part
-                    ' must read as mm/dd/yyyy to match the DATE_FORMAT declared in the control
-                    ' file.
-                    Dim datesep() As String = kvp.Key.ToString.Split(" ")
+                    ' Date and time columns come from the key formatted with the invariant culture,
+                    ' so the date part reads as mm/dd/yyyy to match the DATE_FORMAT declared in the
+                    ' control file.
+                    Dim datesep() As String = kvp.Key.ToString("MM/dd/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture).Split(" ")
                     Dim WQ As String = gage & vbTab & datesep(0) & vbTab & datesep(1) & vbTab & kvp.Value.ToString & vbLf
                     ssfWriter.WriteLine(WQ)
                 End If
@@ -428,7 +430,7 @@ Public Class clsTSPROCWQ
         datWriter.WriteLine("  TIME_1 0:00:00")
         datWriter.WriteLine("  DATE_2 " & dateEnd)
         datWriter.WriteLine("  TIME_2 00:00:00")
-        datWriter.WriteLine("END GET_SERIES_SSF")
+        datWriter.WriteLine("END REDUCE_TIME_SPAN")
 
         datWriter.WriteLine("START HYDROLOGIC_INDICES")
         datWriter.WriteLine("  CONTEXT ALL")
@@ -485,7 +487,7 @@ Public Class clsTSPROCWQ
         datWriter.WriteLine("  TIME_1 12:00:00")
         datWriter.WriteLine("  DATE_2 " & dateEnd)
         datWriter.WriteLine("  TIME_2 12:00:00")
-        datWriter.WriteLine("END GET_SERIES_SSF")
+        datWriter.WriteLine("END REDUCE_TIME_SPAN")
 
         datWriter.WriteLine("START GET_SERIES_SSF")
         datWriter.WriteLine("  CONTEXT ALL")
@@ -502,7 +504,7 @@ Public Class clsTSPROCWQ
         datWriter.WriteLine("  TIME_1 12:00:00")
         datWriter.WriteLine("  DATE_2 " & dateEnd)
         datWriter.WriteLine("  TIME_2 12:00:00")
-        datWriter.WriteLine("END GET_SERIES_SSF")
+        datWriter.WriteLine("END REDUCE_TIME_SPAN")
 
         ' This resamples the observed series onto the simulated timestamps so SERIES_COMPARE can
         ' pair the values one to one.
@@ -544,7 +546,7 @@ Public Class clsTSPROCWQ
     Private Sub RunProcess()
         Dim bWriter As New StreamWriter(batchFile)
         ' Output goes to nul, so success is judged only by whether outFile can be read afterwards.
-        bWriter.WriteLine(tsprocExe & " " & "<" & " " & inFile & " " & ">" & " " & "nul")
+        bWriter.WriteLine("""" & tsprocExe & """" & " " & "<" & " " & """" & inFile & """" & " " & ">" & " " & "nul")
         bWriter.Close()
         bWriter.Dispose()
 
