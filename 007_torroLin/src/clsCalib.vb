@@ -56,9 +56,9 @@ Public Class clsIniCalib
                 ' An empty file makes ReadLine return Nothing, so Split throws and the read
                 ' returns False.
                 lineRead = fileCalibration.ReadLine()
-                Dim values As String() = lineRead.Split(CChar(arrDelim))
-                ' Only the first two parts of the split are used, so "a=b=c" stores key "a" with
-                ' value "b". A line without "=" or a repeated key throws, which makes the read
+                Dim values As String() = lineRead.Split(New Char() {CChar(arrDelim)}, 2)
+                ' The line is split at the first "=" only, so "a=b=c" stores key "a" with
+                ' value "b=c". A line without "=" or a repeated key throws, which makes the read
                 ' return False with the entries added so far kept.
                 dictCalib.Add(values(0).ToString, values(1).ToString)
             Loop Until fileCalibration.EndOfStream
@@ -66,6 +66,7 @@ Public Class clsIniCalib
             fileCalibration = Nothing
             Return True
         Catch ex As Exception
+            If fileCalibration IsNot Nothing Then fileCalibration.Close()
             MessageBox.Show("Error reading calibration input file!")
             Return False
         End Try
@@ -73,19 +74,21 @@ Public Class clsIniCalib
 
     Public Function SaveIniFile(ByVal _iniFile As String) As Boolean
         IniFile = _iniFile
+        Dim fileCalibration As StreamWriter = Nothing
 
         Try
+            If dictCalib Is Nothing Then Return False
             If File.Exists(IniFile) = True Then
                 File.Delete(IniFile)
                 File.Create(IniFile).Close()
             Else
                 File.Create(IniFile).Close()
             End If
-            Dim fileCalibration As New StreamWriter(IniFile)
+            fileCalibration = New StreamWriter(IniFile)
             fileCalibration.AutoFlush = True
 
-            ' If no file was read first, dictCalib is Nothing and the save fails after the file
-            ' has already been emptied.
+            ' If no file was read first, dictCalib is Nothing and the save returns False above,
+            ' before the file is emptied.
             For Each data As KeyValuePair(Of String, String) In dictCalib
                 fileCalibration.WriteLine(data.Key & "=" & data.Value)
             Next
@@ -94,6 +97,7 @@ Public Class clsIniCalib
             fileCalibration = Nothing
             Return True
         Catch ex As Exception
+            If fileCalibration IsNot Nothing Then fileCalibration.Close()
             MessageBox.Show("Error writing calibration input file!")
             Return False
         End Try
