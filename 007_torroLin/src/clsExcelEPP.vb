@@ -30,71 +30,71 @@ Public Class clsExcelEPP
     End Sub
 
     Sub CreateWorksheet(aSheets As String)
-        Dim ePackage = New ExcelPackage(ExcelFileInfo)
-        With ePackage
-            worksheet = ePackage.Workbook.Worksheets.Add(aSheets)
-            .Save()
-        End With
-        ePackage = Nothing
+        Using ePackage = New ExcelPackage(ExcelFileInfo)
+            With ePackage
+                worksheet = ePackage.Workbook.Worksheets.Add(aSheets)
+                .Save()
+            End With
+        End Using
     End Sub
 
     Function FillExcelLSPCSetupData(ByRef aTable As DataTable, aSheet As String)
         'http://www.codeproject.com/Tips/517388/Export-DataTable-to-Excel
-        Dim ePackage = New ExcelPackage(ExcelFileInfo)
-        SheetName = aSheet
-        With ePackage
-            Dim worksheet As ExcelWorksheet = ePackage.Workbook.Worksheets.Add(SheetName)
+        Using ePackage = New ExcelPackage(ExcelFileInfo)
+            SheetName = aSheet
+            With ePackage
+                Dim worksheet As ExcelWorksheet = ePackage.Workbook.Worksheets.Add(SheetName)
 
-            For iCol = 0 To aTable.Columns.Count - 1
-                Dim cName As String = aTable.Columns(iCol).ColumnName.ToString
-                worksheet.Cells(1, iCol + 1).Value = cName
-            Next
-
-            ' Data starts below the header, so table row 0, column 0 lands in cell A2.
-            For ir = 0 To aTable.Rows.Count - 1
-                Dim dataRow As DataRow = aTable.Rows(ir)
-                For dc = 0 To aTable.Columns.Count - 1
-                    worksheet.Cells(ir + 2, dc + 1).Value = dataRow(dc)
+                For iCol = 0 To aTable.Columns.Count - 1
+                    Dim cName As String = aTable.Columns(iCol).ColumnName.ToString
+                    worksheet.Cells(1, iCol + 1).Value = cName
                 Next
-                dataRow = Nothing
-            Next
 
-            .Save()
-        End With
-        ePackage = Nothing
+                ' Data starts below the header, so table row 0, column 0 lands in cell A2.
+                For ir = 0 To aTable.Rows.Count - 1
+                    Dim dataRow As DataRow = aTable.Rows(ir)
+                    For dc = 0 To aTable.Columns.Count - 1
+                        worksheet.Cells(ir + 2, dc + 1).Value = dataRow(dc)
+                    Next
+                    dataRow = Nothing
+                Next
+
+                .Save()
+            End With
+        End Using
         Return True
     End Function
     Function FillExcelAirFile(lType As String, lColumn As Integer, ByRef lSeries As List(Of String), aSheet As String)
         'http://www.codeproject.com/Tips/517388/Export-DataTable-to-Excel
-        Dim ePackage = New ExcelPackage(ExcelFileInfo)
-        SheetName = aSheet
-        With ePackage
-            ' The sheet is chosen by index, so a sheet must already exist.
-            Dim worksheet As ExcelWorksheet = ePackage.Workbook.Worksheets(1)
-            ' Values go down column lColumn from row 1 with no header. Any other lType writes
-            ' nothing, but the file is still saved.
-            Select Case lType
-                Case "String"
-                    For i = 0 To lSeries.Count - 1
-                        Dim aRow = CInt(i) + 1
-                        worksheet.Cells(aRow, lColumn).Value = lSeries(i).ToString
-                    Next
-                Case "Single"
-                    For i = 0 To lSeries.Count - 1
-                        Dim aRow = CInt(i) + 1
-                        ' CSng parses with the current culture.
-                        worksheet.Cells(aRow, lColumn).Value = CSng(lSeries(i))
-                    Next
-            End Select
-            .Save()
-        End With
-        ePackage = Nothing
+        Using ePackage = New ExcelPackage(ExcelFileInfo)
+            SheetName = aSheet
+            With ePackage
+                ' The sheet is chosen by index, so a sheet must already exist.
+                Dim worksheet As ExcelWorksheet = ePackage.Workbook.Worksheets(1)
+                ' Values go down column lColumn from row 1 with no header. Any other lType writes
+                ' nothing, but the file is still saved.
+                Select Case lType
+                    Case "String"
+                        For i = 0 To lSeries.Count - 1
+                            Dim aRow = CInt(i) + 1
+                            worksheet.Cells(aRow, lColumn).Value = lSeries(i).ToString
+                        Next
+                    Case "Single"
+                        For i = 0 To lSeries.Count - 1
+                            Dim aRow = CInt(i) + 1
+                            ' CSng parses with the current culture.
+                            worksheet.Cells(aRow, lColumn).Value = CSng(lSeries(i))
+                        Next
+                End Select
+                .Save()
+            End With
+        End Using
         Return True
     End Function
     Function SaveExcelAirFile()
-        Dim ePackage = New ExcelPackage(ExcelFileInfo)
-        ePackage.Save()
-        ePackage = Nothing
+        Using ePackage = New ExcelPackage(ExcelFileInfo)
+            ePackage.Save()
+        End Using
         Return True
     End Function
 
