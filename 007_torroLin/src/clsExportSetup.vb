@@ -156,7 +156,7 @@ Public Class clsExportSetup
                         ' Text fields are wrapped in single quotes. Numeric fields are written
                         ' bare.
                         strB.Append("'" & dr.Item("LUDESC").ToString & "',")
-                        strB.Append(CSng(dr.Item("AREA_AC")))
+                        strB.Append(CSng(dr.Item("AREA_AC")).ToString(System.Globalization.CultureInfo.InvariantCulture))
                         recordsWritten += 1
                         writer.WriteLine(strB.ToString)
                         strB = Nothing
@@ -180,8 +180,8 @@ Public Class clsExportSetup
                         strB.Append("'" & dr.Item("DELUNAME").ToString & "',")
                         strB.Append(CInt(dr.Item("LUCODE")) & ",")
                         strB.Append("'" & dr.Item("LUDESC").ToString & "',")
-                        strB.Append(CSng(dr.Item("LU_PCT")) & ",")
-                        strB.Append(CSng(dr.Item("PERIMP")))
+                        strB.Append(CSng(dr.Item("LU_PCT")).ToString(System.Globalization.CultureInfo.InvariantCulture) & ",")
+                        strB.Append(CSng(dr.Item("PERIMP")).ToString(System.Globalization.CultureInfo.InvariantCulture))
                         recordsWritten += 1
                         writer.WriteLine(strB.ToString)
                         strB = Nothing
@@ -205,10 +205,10 @@ Public Class clsExportSetup
                         Dim strB As New Text.StringBuilder
                         strB.Append(CInt(dr.Item("SUBBASIN")) & ",")
                         strB.Append(CInt(dr.Item("DELUID")) & ",")
-                        strB.Append(CSng(dr.Item("SLSUR")) & ",")
-                        strB.Append(CSng(dr.Item("LSUR")) & ",")
-                        strB.Append(CSng(dr.Item("MELEVFT")) & ",")
-                        strB.Append(CSng(dr.Item("RMELEVFT")))
+                        strB.Append(CSng(dr.Item("SLSUR")).ToString(System.Globalization.CultureInfo.InvariantCulture) & ",")
+                        strB.Append(CSng(dr.Item("LSUR")).ToString(System.Globalization.CultureInfo.InvariantCulture) & ",")
+                        strB.Append(CSng(dr.Item("MELEVFT")).ToString(System.Globalization.CultureInfo.InvariantCulture) & ",")
+                        strB.Append(CSng(dr.Item("RMELEVFT")).ToString(System.Globalization.CultureInfo.InvariantCulture))
                         recordsWritten += 1
                         writer.WriteLine(strB.ToString)
                         strB = Nothing
@@ -227,17 +227,17 @@ Public Class clsExportSetup
                         strB.Append(CInt(dr.Item("TRGID")) & ",")
                         strB.Append(CInt(dr.Item("CONTROL")) & ",")
                         strB.Append(CInt(dr.Item("LAKEFLG")) & ",")
-                        strB.Append(CSng(dr.Item("INITDEPTH")) & ",")
-                        strB.Append(CSng(dr.Item("LENGHT")) & ",")
-                        strB.Append(CSng(dr.Item("SLOPE")) & ",")
-                        strB.Append(CSng(dr.Item("WIDTH")) & ",")
-                        strB.Append(CSng(dr.Item("DEPTH")) & ",")
-                        strB.Append(CSng(dr.Item("R1")) & ",")
-                        strB.Append(CSng(dr.Item("R2")) & ",")
-                        strB.Append(CSng(dr.Item("W1")) & ",")
-                        strB.Append(CSng(dr.Item("MANNINGSN")) & ",")
-                        strB.Append(CSng(dr.Item("CRRAT")) & ",")
-                        strB.Append(CSng(dr.Item("KS")) & ",")
+                        strB.Append(CSng(dr.Item("INITDEPTH")).ToString(System.Globalization.CultureInfo.InvariantCulture) & ",")
+                        strB.Append(CSng(dr.Item("LENGHT")).ToString(System.Globalization.CultureInfo.InvariantCulture) & ",")
+                        strB.Append(CSng(dr.Item("SLOPE")).ToString(System.Globalization.CultureInfo.InvariantCulture) & ",")
+                        strB.Append(CSng(dr.Item("WIDTH")).ToString(System.Globalization.CultureInfo.InvariantCulture) & ",")
+                        strB.Append(CSng(dr.Item("DEPTH")).ToString(System.Globalization.CultureInfo.InvariantCulture) & ",")
+                        strB.Append(CSng(dr.Item("R1")).ToString(System.Globalization.CultureInfo.InvariantCulture) & ",")
+                        strB.Append(CSng(dr.Item("R2")).ToString(System.Globalization.CultureInfo.InvariantCulture) & ",")
+                        strB.Append(CSng(dr.Item("W1")).ToString(System.Globalization.CultureInfo.InvariantCulture) & ",")
+                        strB.Append(CSng(dr.Item("MANNINGSN")).ToString(System.Globalization.CultureInfo.InvariantCulture) & ",")
+                        strB.Append(CSng(dr.Item("CRRAT")).ToString(System.Globalization.CultureInfo.InvariantCulture) & ",")
+                        strB.Append(CSng(dr.Item("KS")).ToString(System.Globalization.CultureInfo.InvariantCulture) & ",")
                         ' The two irrigation columns are always written as zero.
                         strB.Append("0.0, 0.0")
                         recordsWritten += 1
@@ -304,7 +304,7 @@ Public Class clsExportSetup
                         Dim strB As New Text.StringBuilder
                         strB.Append(CInt(dr.Item("SUBBASIN")) & ",")
                         strB.Append(CInt(dr.Item("WSTNUM")) & ",")
-                        strB.Append(CSng(dr.Item("FRACTION")) & ",")
+                        strB.Append(CSng(dr.Item("FRACTION")).ToString(System.Globalization.CultureInfo.InvariantCulture) & ",")
                         strB.Append(CInt(dr.Item("WSRANK")))
                         recordsWritten += 1
                         writer.WriteLine(strB.ToString)
@@ -323,7 +323,7 @@ Public Class clsExportSetup
                         If dr.Item("ELEVATION_FT") Is DBNull.Value Then
                             strB.Append("0.0")
                         Else
-                            strB.Append(CSng(dr.Item("ELEVATION_FT")))
+                            strB.Append(CSng(dr.Item("ELEVATION_FT")).ToString(System.Globalization.CultureInfo.InvariantCulture))
                         End If
 
                         recordsWritten += 1
