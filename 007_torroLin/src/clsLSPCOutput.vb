@@ -219,7 +219,7 @@ Friend Class clsLSPCOutput
                     drow = Nothing
 
                     'now populate monthly table
-                    If yrmoint = tempMo Then
+                    If yrmoint = tempMo OrElse cntr = 0 Then
                         valArr(0) += rVol
                         valArr(1) += SSEDOUT
                         valArr(2) += POQUAL1
@@ -328,6 +328,8 @@ Friend Class clsLSPCOutput
             MessageBox.Show("Error reading LSPC outputfilev..." & vbCrLf _
                             & ex.Message & vbCrLf & ex.StackTrace)
             Return False
+        Finally
+            sr.Close()
         End Try
 
 
@@ -487,6 +489,8 @@ Friend Class clsLSPCOutput
             MessageBox.Show("Error reading LSPC outputfilev..." & vbCrLf _
                             & ex.Message & vbCrLf & ex.StackTrace)
             Return False
+        Finally
+            sr.Close()
         End Try
 
 
@@ -573,6 +577,8 @@ Friend Class clsLSPCOutput
             MessageBox.Show("Error reading LSPC outputfile..." & vbCrLf _
                             & ex.Message & vbCrLf & ex.StackTrace)
             Return False
+        Finally
+            sr.Close()
         End Try
 
 
@@ -675,6 +681,8 @@ Friend Class clsLSPCOutput
             MessageBox.Show("Error reading LSPC outputfile..." & vbCrLf _
                             & ex.Message & vbCrLf & ex.StackTrace)
             Return False
+        Finally
+            sr.Close()
         End Try
 
 
