@@ -131,8 +131,10 @@ Class clsLanduseOut
             ' stays 0.
             numfld = fldCount
             Debug.WriteLine("Numflds=" & numfld.ToString)
+            srInFile.Close()
             srInFile = Nothing
         Catch ex As Exception
+            srInFile.Close()
             MessageBox.Show("Error reading Landuse Summary Header File..." + vbCrLf + ex.Message + vbCrLf + ex.StackTrace)
         End Try
     End Sub
@@ -216,7 +218,7 @@ Class clsLanduseOut
                 ' by the area to give depths, e.g. 12.5 / 50 = 0.250 in.
                 area = words(3)
                 row(0) = sub_id.ToString
-                row(1) = luname.ToString
+                row(1) = If(luname, String.Empty)
                 row(2) = words(2).ToString
 
                 ' A zero or negative area writes all zeros rather than dividing by it.
@@ -334,7 +336,7 @@ Class clsLanduseOut
                 LUDict.TryGetValue(imlink, area)
 
                 row(0) = sub_id.ToString
-                row(1) = luname.ToString
+                row(1) = If(luname, String.Empty)
                 row(2) = words(2).ToString
                 Select Case LanduseOut
                     Case 1
