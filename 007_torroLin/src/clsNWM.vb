@@ -98,21 +98,22 @@ Public Class clsNWM
         ' This blocks the UI thread until the client exits. Only ApplicationException is
         ' caught here; a missing executable throws into the caller's Catch.
         Try
-            Dim NWMproc As Process = New Process
-            With NWMproc.StartInfo
-                .FileName = NWMProcExe
-                .Arguments = """" & inputFile & """"
-                .CreateNoWindow = False
-            End With
-            NWMproc.Start()
-            Application.DoEvents()
-            Do
-                Try
-                    NWMproc.WaitForExit()
-                Catch ex As Exception
+            Using NWMproc As Process = New Process
+                With NWMproc.StartInfo
+                    .FileName = NWMProcExe
+                    .Arguments = """" & inputFile & """"
+                    .CreateNoWindow = False
+                End With
+                NWMproc.Start()
+                Application.DoEvents()
+                Do
+                    Try
+                        NWMproc.WaitForExit()
+                    Catch ex As Exception
 
-                End Try
-            Loop Until NWMproc.HasExited = True
+                    End Try
+                Loop Until NWMproc.HasExited = True
+            End Using
         Catch e As ApplicationException
         End Try
     End Sub
