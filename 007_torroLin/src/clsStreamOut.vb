@@ -81,10 +81,10 @@ Friend Class clsStreamOut
                 If str.Contains("TT Label") Then
                     Do
                         ' Only lines after "TT Label" are counted, up to the first line with no
-                        ' space, and a second "TT Label" section adds to the same count. If the
-                        ' section runs to end of file, ReadLine returns Nothing, Split throws and
-                        ' numfld stays 0.
+                        ' space, and a second "TT Label" section adds to the same count. A
+                        ' section that runs to end of file ends the count there.
                         str = rdr.ReadLine
+                        If str Is Nothing Then Exit Do
                         Dim h() As String = str.Split(" ")
                         If h.Length = 1 Then
                             Exit Do
@@ -99,10 +99,11 @@ Friend Class clsStreamOut
             ' every later block.
             numfld = numFlds + 24
             Debug.WriteLine("Numflds=" & numfld.ToString)
-            rdr.Close()
-            rdr = Nothing
         Catch ex As Exception
             MessageBox.Show("Error reading Stream Summary Header File..." & vbCrLf & ex.Message & vbCrLf & ex.StackTrace)
+        Finally
+            rdr.Close()
+            rdr = Nothing
         End Try
 
     End Sub
@@ -261,9 +262,9 @@ Friend Class clsStreamOut
         Dim sum As Double = 0
         Dim idx As Integer = 0
 
-        ' Seconds in a 365-day year, 31,536,000. The same value is kept for every period, monthly
+        ' Seconds in a 365.25-day year, 31,557,600. The same value is kept for every period, monthly
         ' included.
-        Dim div As Double = (365 * 24 * 3600)
+        Dim div As Double = (365.25 * 24 * 3600)
         Dim DayDiv As Double = 365.25
         Try
             tstr = rdr.ReadLine
@@ -283,7 +284,7 @@ Friend Class clsStreamOut
                             q(0) = t(0)
                             q(1) = "Annual"
                             q(1 + i) = t(3)
-                            div = (365 * 24 * 3600)
+                            div = (365.25 * 24 * 3600)
                             DayDiv = 365.25
                         Case 2
                             lblGrid = "Stream Load Summary (Yearly, WQ in lbs/d, Sediment in tons/d)"
@@ -291,7 +292,7 @@ Friend Class clsStreamOut
                             q(1) = CType(t(3), Date).Year.ToString
                             q(1 + i) = t(4)
 
-                            div = (365 * 24 * 3600)
+                            div = (365.25 * 24 * 3600)
                             DayDiv = 365.25
                         Case 3
                             lblGrid = "Stream Load Summary (Monthly, WQ in lbs/d, Sediment in tons/d)"
@@ -301,7 +302,7 @@ Friend Class clsStreamOut
                             Dim y As Integer = tdat.Year
                             q(1) = smonth(m - 1) & y.ToString
                             q(1 + i) = t(4)
-                            div = (365 * 24 * 3600)
+                            div = (365.25 * 24 * 3600)
                             ' Monthly loads are divided by the days in that month, e.g. 3,100 in
                             ' March gives 100.000 per day. February always uses 28, leap years
                             ' included.
@@ -365,7 +366,7 @@ Friend Class clsStreamOut
         Dim sum As Double = 0
         Dim idx As Integer = 0
 
-        Dim div As Double = (365 * 24 * 3600)
+        Dim div As Double = (365.25 * 24 * 3600)
         Dim DayDiv As Double = 365.25
         Try
             tstr = rdr.ReadLine
@@ -383,7 +384,7 @@ Friend Class clsStreamOut
                             q(0) = t(0)
                             q(1) = "Annual"
                             q(1 + i) = t(3)
-                            div = (365 * 24 * 3600)
+                            div = (365.25 * 24 * 3600)
                             DayDiv = 365.25
                         Case 2
                             lblGrid = "Stream Load Summary (Yearly, WQ in lbs/d, Sediment in tons/d)"
@@ -391,7 +392,7 @@ Friend Class clsStreamOut
                             q(1) = CType(t(3), Date).Year.ToString
                             q(1 + i) = t(4)
 
-                            div = (365 * 24 * 3600)
+                            div = (365.25 * 24 * 3600)
                             DayDiv = 365.25
                         Case 3
                             lblGrid = "Stream Load Summary (Monthly, WQ in lbs/d, Sediment in tons/d)"
@@ -401,7 +402,7 @@ Friend Class clsStreamOut
                             Dim y As Integer = tdat.Year
                             q(1) = smonth(m - 1) & y.ToString
                             q(1 + i) = t(4)
-                            div = (365 * 24 * 3600)
+                            div = (365.25 * 24 * 3600)
                             DayDiv = sday(m - 1)
                     End Select
                     t = Nothing
