@@ -97,6 +97,9 @@ Public Class clsWDMAir
             dictAir.TryGetValue(key, lst)
             Try
                 WriteUCIFile(key, lst)
+                If System.IO.File.Exists(airFile) Then
+                    System.IO.File.Delete(airFile)
+                End If
                 RunProcess()
                 ' Any existing output for this station is removed before the new file is written
                 ' under the same name.
@@ -302,15 +305,15 @@ Public Class clsWDMAir
 
 
             ' Data set numbers are padded to three digits, so 7 becomes "007" and 45 becomes
-            ' "045", while 100 and above are written as they are. lstDSN needs at least seven
-            ' entries that CInt can read, in the order PREC, PEVT, ATEM, WIND, SOLR, DEWP, CLOU,
-            ' which matches COPY operations 1 to 7.
+            ' "045", while 100 and above are right-aligned in the four-column number field, so
+            ' 1000 fills it. lstDSN needs at least seven entries that CInt can read, in the order
+            ' PREC, PEVT, ATEM, WIND, SOLR, DEWP, CLOU, which matches COPY operations 1 to 7.
             If CInt(lstDSN(0).ToString) < 10 Then
                 app = "WDM    " & "00" & lstDSN(0).ToString
             ElseIf CInt(lstDSN(0).ToString) < 100 Then
                 app = "WDM    " & "0" & lstDSN(0).ToString
             Else
-                app = "WDM    " & lstDSN(0).ToString
+                app = "WDM   " & CInt(lstDSN(0).ToString).ToString.PadLeft(4)
             End If
             sw.WriteLine(app & " PREC     ENGLZERO          SAME COPY     1     INPUT  MEAN")
 
@@ -319,7 +322,7 @@ Public Class clsWDMAir
             ElseIf CInt(lstDSN(1).ToString) < 100 Then
                 app = "WDM    " & "0" & lstDSN(1).ToString
             Else
-                app = "WDM    " & lstDSN(1).ToString
+                app = "WDM   " & CInt(lstDSN(1).ToString).ToString.PadLeft(4)
             End If
             sw.WriteLine(app & " PEVT     ENGLZERO          SAME COPY     2     INPUT  MEAN")
 
@@ -328,7 +331,7 @@ Public Class clsWDMAir
             ElseIf CInt(lstDSN(2).ToString) < 100 Then
                 app = "WDM    " & "0" & lstDSN(2).ToString
             Else
-                app = "WDM    " & lstDSN(2).ToString
+                app = "WDM   " & CInt(lstDSN(2).ToString).ToString.PadLeft(4)
             End If
             sw.WriteLine(app & " ATEM     ENGLZERO          SAME COPY     3     INPUT  MEAN")
 
@@ -337,7 +340,7 @@ Public Class clsWDMAir
             ElseIf CInt(lstDSN(3).ToString) < 100 Then
                 app = "WDM    " & "0" & lstDSN(3).ToString
             Else
-                app = "WDM    " & lstDSN(3).ToString
+                app = "WDM   " & CInt(lstDSN(3).ToString).ToString.PadLeft(4)
             End If
             sw.WriteLine(app & " WIND     ENGLZERO          SAME COPY     4     INPUT  MEAN")
 
@@ -346,7 +349,7 @@ Public Class clsWDMAir
             ElseIf CInt(lstDSN(4).ToString) < 100 Then
                 app = "WDM    " & "0" & lstDSN(4).ToString
             Else
-                app = "WDM    " & lstDSN(4).ToString
+                app = "WDM   " & CInt(lstDSN(4).ToString).ToString.PadLeft(4)
             End If
             sw.WriteLine(app & " SOLR     ENGLZERO          SAME COPY     5     INPUT  MEAN")
 
@@ -355,7 +358,7 @@ Public Class clsWDMAir
             ElseIf CInt(lstDSN(5).ToString) < 100 Then
                 app = "WDM    " & "0" & lstDSN(5).ToString
             Else
-                app = "WDM    " & lstDSN(5).ToString
+                app = "WDM   " & CInt(lstDSN(5).ToString).ToString.PadLeft(4)
             End If
             sw.WriteLine(app & " DEWP     ENGLZERO          SAME COPY     6     INPUT  MEAN")
 
@@ -364,7 +367,7 @@ Public Class clsWDMAir
             ElseIf CInt(lstDSN(6).ToString) < 100 Then
                 app = "WDM    " & "0" & lstDSN(6).ToString
             Else
-                app = "WDM    " & lstDSN(6).ToString
+                app = "WDM   " & CInt(lstDSN(6).ToString).ToString.PadLeft(4)
             End If
             sw.WriteLine(app & " CLOU     ENGLZERO          SAME COPY     7     INPUT  MEAN")
 
@@ -389,9 +392,9 @@ Public Class clsWDMAir
 
     Private Sub RunProcess()
 
-        ' The executable and deck paths are joined with one space and no quotes.
+        ' The executable and deck paths are each quoted and joined with one space.
         Using sw As New StreamWriter(batchFile)
-            sw.WriteLine(HSPFexe & " " & uciFile)
+            sw.WriteLine("""" & HSPFexe & """ """ & uciFile & """")
         End Using
 
         Dim myProcess As New Process
@@ -433,7 +436,7 @@ Public Class clsWDMAir
                     userSubKeys = userProgramRoot.GetSubKeyNames
                     Dim HspfRoot As RegistryKey
                     HspfRoot = userProgramRoot.OpenSubKey("HSPF")
-                    If Not HspfRoot.Equals(VariantType.Null) Then
+                    If HspfRoot IsNot Nothing Then
                         Dim HspfSubKey As String()
                         HspfSubKey = HspfRoot.GetSubKeyNames
                         Dim us As String
