@@ -243,7 +243,7 @@ Partial Public Class frmCalib
                 pListSim = Nothing
                 pListTime = Nothing
             Catch exTS As Exception
-                Windows.Forms.MessageBox.Show("Error in generating time series plot!\r\n" & exTS.Message & "\r\n" & exTS.StackTrace)
+                Windows.Forms.MessageBox.Show("Error in generating time series plot!" & vbCrLf & exTS.Message & vbCrLf & exTS.StackTrace)
             End Try
 
             FillMetricsTable()
