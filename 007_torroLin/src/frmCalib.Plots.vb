@@ -40,7 +40,7 @@ Partial Public Class frmCalib
             qobs.Add(qval)
 
             'next quantile
-            perc = perc + 0.01
+            perc = Math.Round(perc + 0.01, 2)
         Loop While perc <= 0.99
 
         'get min and max for scaling
@@ -343,7 +343,8 @@ Partial Public Class frmCalib
             aFile.SetKeyText("HYDCalib", "AreaRatio", AreaRatio.ToString, "")
             aFile.SetKeyText("HYDCalib", "Alpha", Alpha.ToString, "")
             aFile.Save("")
-        Catch
+        Catch ex As Exception
+            UpdateLabel("Settings could not be saved: " & ex.Message)
         Finally
         End Try
 
