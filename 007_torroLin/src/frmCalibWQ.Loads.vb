@@ -586,6 +586,7 @@ Partial Public Class frmCalibWQ
         Else
             ' A cancelled dialog returns before ReadLSPCInpFile and CheckControlValues, leaving
             ' LSPCInpFile unchanged.
+            theDialog.Dispose()
             Exit Sub
         End If
         theDialog.Dispose()
