@@ -229,6 +229,7 @@ Partial Public Class frmCalibWQ
             ReadObservedWaterQuality()
             CheckControlValues()
         Catch ex As Exception
+            objFileIn.Dispose()
             MessageBox.Show(WQObsFile & " Is Not a valid WQ observed file!" & vbCrLf & ex.Message & vbCrLf & ex.StackTrace)
             ' isValidWQObsFile was set to True after the header was read. A failure during grid or
             ' menu setup sets it back here.
