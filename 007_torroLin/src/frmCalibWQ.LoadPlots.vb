@@ -153,6 +153,9 @@ Partial Public Class frmCalibWQ
             zgvWQPLoad.Refresh()
 
         Catch ex As Exception
+            MessageBox.Show("Error in generating time series load plot! " & vbCrLf _
+                            & ex.Message & vbCrLf _
+                            & ex.StackTrace)
         End Try
     End Sub
 
