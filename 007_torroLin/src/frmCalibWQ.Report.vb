@@ -336,6 +336,7 @@ Partial Public Class frmCalibWQ
             txtBox.Text = openFileDialog1.FileName
             Me.NWISwdmFile = txtBox.Text
         Else
+            openFileDialog1.Dispose()
             Exit Sub
         End If
 
