@@ -43,75 +43,81 @@ Partial Public Class frmLSPCBasins
 
         ' Only the three names added to lstTables above are visited. Any other Case runs only if
         ' its table name is added to the list.
-        For j As Integer = 0 To lstTables.Count - 1
-            Dim strTableName As String = lstTables.Item(j).ToString
-            Select Case strTableName
-                Case "[Input-Output File Paths]"
-                    Dim strOutputPath As String = ProjectFolder & "\output"
-                    Dim strInputOutputPath As String = "INSERT INTO [Input-Output File Paths](OUTPUT_PATH, WEATHER_PATH) VALUES (?, ?)"
-                    cmd.CommandText = strInputOutputPath.ToString
-                    ' OLE DB binds "?" markers by position, not by name. These AddWithValue calls
-                    ' must stay in the same order as the column list.
-                    cmd.Parameters.AddWithValue("OUTPUT_PATH", strOutputPath)
-                    ' A Nothing weather folder is sent as an empty string so the second marker
-                    ' still receives a value.
-                    cmd.Parameters.AddWithValue("WEATHER_PATH", If(WeatherFolder, String.Empty))
-                    Dim num As Integer = cmd.ExecuteNonQuery()
-                    ' The command object is reused for the later inserts, so the parameters are
-                    ' cleared before those run.
-                    cmd.Parameters.Clear()
-                    lNumRowsChanged += num
-                    strInputOutputPath = Nothing
-                Case "[Output Time]"
-                    Dim outputTime As New System.Text.StringBuilder
-                    outputTime.Append("INSERT INTO [Output Time] ")
-                    outputTime.Append("(OUTSTART, OUTEND, OUTOPTION) ")
-                    outputTime.Append("VALUES (")
-                    ' begSim and endSim are spliced into the SQL as they are. They must already
-                    ' hold the #MM/DD/YYYY# date literals built by the year handlers, for example
-                    ' #01/01/2005#.
-                    outputTime.Append(begSim & ",")
-                    outputTime.Append(endSim & ",")
-                    outputTime.Append("1)")
-                    cmd.CommandText = outputTime.ToString
-                    Dim num As Integer = cmd.ExecuteNonQuery()
-                    lNumRowsChanged += num
-                    outputTime = Nothing
-                Case "[Simulation Time]"
-                    Dim simTime As New System.Text.StringBuilder
-                    simTime.Append("INSERT INTO [Simulation Time]  ")
-                    simTime.Append("(RUNSTART, RUNEND, [DELT_MIN]) ")
-                    simTime.Append("VALUES (")
-                    simTime.Append(begSim & ",")
-                    simTime.Append(endSim & ",")
-                    ' The step column is named in minutes, so 60 gives a 60-minute simulation
-                    ' step.
-                    simTime.Append("60)")
-                    cmd.CommandText = simTime.ToString
-                    Dim num As Integer = cmd.ExecuteNonQuery()
-                    lNumRowsChanged += num
-                    simTime = Nothing
-                Case "[TMDLTable]"
-                    Dim dtTMDL As DataTable = LSPCDataSet.Tables.Item(19)
-                    For Each dr As DataRow In dtTMDL.Rows
-                        Dim sbTMDL As New System.Text.StringBuilder
-                        sbTMDL.Append("INSERT INTO [TMDLTable]  ")
-                        sbTMDL.Append("(SUBBASIN, DELUID, DWQID, REDUCE) ")
-                        sbTMDL.Append("VALUES (")
-                        sbTMDL.Append(CInt(dr.Item(0)) & ",")
-                        sbTMDL.Append(CInt(dr.Item(1)) & ",")
-                        sbTMDL.Append(CInt(dr.Item(2)) & ",")
-                        sbTMDL.Append(CSng(dr.Item(3)) & ")")
-                        cmd.CommandText = sbTMDL.ToString
+        Try
+            For j As Integer = 0 To lstTables.Count - 1
+                Dim strTableName As String = lstTables.Item(j).ToString
+                Select Case strTableName
+                    Case "[Input-Output File Paths]"
+                        Dim strOutputPath As String = ProjectFolder & "\output"
+                        Dim strInputOutputPath As String = "INSERT INTO [Input-Output File Paths](OUTPUT_PATH, WEATHER_PATH) VALUES (?, ?)"
+                        cmd.CommandText = strInputOutputPath.ToString
+                        ' OLE DB binds "?" markers by position, not by name. These AddWithValue calls
+                        ' must stay in the same order as the column list.
+                        cmd.Parameters.AddWithValue("OUTPUT_PATH", strOutputPath)
+                        ' A Nothing weather folder is sent as an empty string so the second marker
+                        ' still receives a value.
+                        cmd.Parameters.AddWithValue("WEATHER_PATH", If(WeatherFolder, String.Empty))
+                        Dim num As Integer = cmd.ExecuteNonQuery()
+                        ' The command object is reused for the later inserts, so the parameters are
+                        ' cleared before those run.
+                        cmd.Parameters.Clear()
+                        lNumRowsChanged += num
+                        strInputOutputPath = Nothing
+                    Case "[Output Time]"
+                        Dim outputTime As New System.Text.StringBuilder
+                        outputTime.Append("INSERT INTO [Output Time] ")
+                        outputTime.Append("(OUTSTART, OUTEND, OUTOPTION) ")
+                        outputTime.Append("VALUES (")
+                        ' begSim and endSim are spliced into the SQL as they are. They must already
+                        ' hold the #MM/DD/YYYY# date literals built by the year handlers, for example
+                        ' #01/01/2005#.
+                        outputTime.Append(begSim & ",")
+                        outputTime.Append(endSim & ",")
+                        outputTime.Append("1)")
+                        cmd.CommandText = outputTime.ToString
                         Dim num As Integer = cmd.ExecuteNonQuery()
                         lNumRowsChanged += num
-                        sbTMDL = Nothing
-                    Next
-            End Select
-        Next
-        transaction.Commit()
-        transaction.Dispose()
-        cmd.Dispose()
+                        outputTime = Nothing
+                    Case "[Simulation Time]"
+                        Dim simTime As New System.Text.StringBuilder
+                        simTime.Append("INSERT INTO [Simulation Time]  ")
+                        simTime.Append("(RUNSTART, RUNEND, [DELT_MIN]) ")
+                        simTime.Append("VALUES (")
+                        simTime.Append(begSim & ",")
+                        simTime.Append(endSim & ",")
+                        ' The step column is named in minutes, so 60 gives a 60-minute simulation
+                        ' step.
+                        simTime.Append("60)")
+                        cmd.CommandText = simTime.ToString
+                        Dim num As Integer = cmd.ExecuteNonQuery()
+                        lNumRowsChanged += num
+                        simTime = Nothing
+                    Case "[TMDLTable]"
+                        Dim dtTMDL As DataTable = LSPCDataSet.Tables.Item(19)
+                        For Each dr As DataRow In dtTMDL.Rows
+                            Dim sbTMDL As New System.Text.StringBuilder
+                            sbTMDL.Append("INSERT INTO [TMDLTable]  ")
+                            sbTMDL.Append("(SUBBASIN, DELUID, DWQID, REDUCE) ")
+                            sbTMDL.Append("VALUES (")
+                            sbTMDL.Append(CInt(dr.Item(0)) & ",")
+                            sbTMDL.Append(CInt(dr.Item(1)) & ",")
+                            sbTMDL.Append(CInt(dr.Item(2)) & ",")
+                            sbTMDL.Append(CSng(dr.Item(3)) & ")")
+                            cmd.CommandText = sbTMDL.ToString
+                            Dim num As Integer = cmd.ExecuteNonQuery()
+                            lNumRowsChanged += num
+                            sbTMDL = Nothing
+                        Next
+                End Select
+            Next
+            transaction.Commit()
+        Catch
+            transaction.Rollback()
+            Throw
+        Finally
+            transaction.Dispose()
+            cmd.Dispose()
+        End Try
 
         Return lNumRowsChanged
     End Function
@@ -123,6 +129,7 @@ Partial Public Class frmLSPCBasins
 
         dbconnect.Open()
         Dim dtSchema As DataTable = dbconnect.GetSchema("tables")
+        dbconnect.Dispose()
 
         Dim dseDMR As New List(Of String)
 
@@ -192,7 +199,7 @@ Partial Public Class frmLSPCBasins
         Dim lspcexe As String = System.IO.Path.Combine(CStr(AppFolder), LSPCExeModel)
         Dim p As New System.Diagnostics.Process()
         p.StartInfo.FileName = lspcexe
-        p.StartInfo.Arguments = ProjectDatabase
+        p.StartInfo.Arguments = """" & ProjectDatabase & """"
         p.Start()
     End Sub
     Private Sub mnuWriteInp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuWriteInp.Click
@@ -298,7 +305,7 @@ Partial Public Class frmLSPCBasins
     Private Sub txtDepA_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtDepA.TextChanged
         ' Only positive coefficients are kept. Any other entry puts back the last accepted value,
         ' which raises TextChanged again with a value that passes.
-        if CSng(txtDepA.Text) > 0 then
+        if IsNumeric(txtDepA.Text) AndAlso CSng(txtDepA.Text) > 0 then
             DepthAlpha = CSng(txtDepA.Text)
         Else
             txtDepA.Text = depthAlpha
@@ -306,7 +313,7 @@ Partial Public Class frmLSPCBasins
     End Sub
 
     Private Sub txtDepB_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtDepB.TextChanged
-        if csng(txtDepB.Text) > 0 then
+        if IsNumeric(txtDepB.Text) AndAlso csng(txtDepB.Text) > 0 then
             DepthBeta = CSng(txtDepB.Text)
         Else
             txtDepB.Text = depthBeta
@@ -315,7 +322,7 @@ Partial Public Class frmLSPCBasins
     End Sub
 
     Private Sub txtWidA_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtWidA.TextChanged
-        If  CSng(txtWidA.Text) > 0 then
+        If  IsNumeric(txtWidA.Text) AndAlso CSng(txtWidA.Text) > 0 then
             WidthAlpha = CSng(txtWidA.Text)
         Else
             txtWidA.Text = WidthAlpha
@@ -324,7 +331,7 @@ Partial Public Class frmLSPCBasins
     End Sub
 
     Private Sub txtWidB_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtWidB.TextChanged
-        If CSng(txtWidB.Text) > 0 Then
+        If IsNumeric(txtWidB.Text) AndAlso CSng(txtWidB.Text) > 0 Then
             WidthBeta = CSng(txtWidB.Text)
         Else
             txtWidB.Text = WidthBeta
@@ -455,6 +462,7 @@ Partial Public Class frmLSPCBasins
             LandLayerType = lstLandType.IndexOf(Landuse)
 
         Catch
+            ReadGISFile.Dispose()
             MessageBox.Show("Error reading GIS processed file!")
         End Try
 
