@@ -46,6 +46,7 @@ Partial Public Class frmLSPCBasins
     Private IsSWMMRunStormwaterModule As Boolean = Nothing
     Private ErrMsg As String = String.Empty                                    'Try/Catch error message
     Private OutputErrMsg As String                                             'Adding Process error message
+    Private isProjectLoadFailed As Boolean = False                             'set when the project file cannot be read or created
 
 #End Region
 
@@ -162,9 +163,10 @@ Partial Public Class frmLSPCBasins
         startyear = endyear - 10
         Dim LSPCenddate As String = "12/31/" + endyear.ToString
         Dim LSPCstartdate As String = "01/01/" + startyear.ToString
-        dtEndDate.Value = Date.Parse(LSPCenddate)
-        dtStartDate.Value = Date.Parse(LSPCstartdate)
+        dtEndDate.Value = Date.ParseExact(LSPCenddate, "MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture)
+        dtStartDate.Value = Date.ParseExact(LSPCstartdate, "MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture)
         AddHandler GisUtil.Progress, AddressOf UpdProg
+        If isProjectLoadFailed Then Me.BeginInvoke(New MethodInvoker(AddressOf Me.Close))
 
     End Sub
 
@@ -260,8 +262,8 @@ Partial Public Class frmLSPCBasins
             End If
         Catch ex As Exception
             System.Windows.Forms.MessageBox.Show("Error!" & vbCrLf & vbCrLf & ex.Message & ex.StackTrace)
-            Me.Close()
-            MyBase.Dispose()
+            ' The form cannot close while it is still being constructed; Load closes it instead.
+            isProjectLoadFailed = True
         End Try
     End Sub
 #End Region
