@@ -151,7 +151,7 @@ ExitNested:
                         curElevTot += curOverlapArea * curElev
                     End If
                 Next
-                curElevTot /= curFeatAreaTot
+                If curFeatAreaTot > 0 Then curElevTot /= curFeatAreaTot
                 GisUtil.SetFeatureValue(lSBLayerIndex, lAveElevFieldIndex, j - 1, curElevTot)
             Next
 
