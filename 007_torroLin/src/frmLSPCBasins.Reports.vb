@@ -425,10 +425,12 @@ Partial Public Class frmLSPCBasins
             lSinkhole_area = CSng(LSPCDataRow(4))
 
             ' Codes are matched to the String keys by their plain integer text, so a key stored as
-            ' "021" misses code 21. A miss leaves lluse as Nothing and the Name call throws. There
-            ' is no Try here, so that ends the whole report in the caller's handler.
-            dictLanduse(LandLayerType).TryGetValue(lLanduseIndex, lluse)
-            lcname = lluse.Name.ToString
+            ' "021" misses code 21. A miss uses the code text as the name.
+            If dictLanduse(LandLayerType).TryGetValue(lLanduseIndex, lluse) Then
+                lcname = lluse.Name.ToString
+            Else
+                lcname = lLanduseIndex.ToString
+            End If
 
             'Add pervious area
             LSPCDataTable.Rows.Add(lSubbasinIndex, lLanduseIndex, lcname, lPerv_Area)
