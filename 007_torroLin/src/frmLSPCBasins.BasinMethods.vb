@@ -64,12 +64,12 @@ Partial Public Class frmLSPCBasins
             ' layer has CONSTITUEN, and the Rev routine otherwise.
             If IsField(ClimLayerIndex, "CONSTITUEN") = True Then
                 optionWea = "NCDC"
-                Call AssignMetStationsByProximity(optionRain, SubbasinLayerFileName, ClimLayerName, "ATEM", PeriodFrom, PeriodTo)
-                Call AssignMetStationsByProximity(optionRain, SubbasinLayerFileName, ClimLayerName, "PEVT", PeriodFrom, PeriodTo)
-                Call AssignMetStationsByProximity(optionRain, SubbasinLayerFileName, ClimLayerName, "SOLR", PeriodFrom, PeriodTo)
-                Call AssignMetStationsByProximity(optionRain, SubbasinLayerFileName, ClimLayerName, "WIND", PeriodFrom, PeriodTo)
-                Call AssignMetStationsByProximity(optionRain, SubbasinLayerFileName, ClimLayerName, "DEWP", PeriodFrom, PeriodTo)
-                Call AssignMetStationsByProximity(optionRain, SubbasinLayerFileName, ClimLayerName, "CLOU", PeriodFrom, PeriodTo)
+                Call AssignMetStationsByProximity(optionWea, SubbasinLayerFileName, ClimLayerName, "ATEM", PeriodFrom, PeriodTo)
+                Call AssignMetStationsByProximity(optionWea, SubbasinLayerFileName, ClimLayerName, "PEVT", PeriodFrom, PeriodTo)
+                Call AssignMetStationsByProximity(optionWea, SubbasinLayerFileName, ClimLayerName, "SOLR", PeriodFrom, PeriodTo)
+                Call AssignMetStationsByProximity(optionWea, SubbasinLayerFileName, ClimLayerName, "WIND", PeriodFrom, PeriodTo)
+                Call AssignMetStationsByProximity(optionWea, SubbasinLayerFileName, ClimLayerName, "DEWP", PeriodFrom, PeriodTo)
+                Call AssignMetStationsByProximity(optionWea, SubbasinLayerFileName, ClimLayerName, "CLOU", PeriodFrom, PeriodTo)
             Else
                 optionWea = "NLDAS"
                 Call AssignMetStationsByProximityRev(optionRain, optionWea, SubbasinLayerFileName, ClimLayerName, "ATEM", PeriodFrom, PeriodTo)
@@ -501,6 +501,7 @@ Partial Public Class frmLSPCBasins
                 ' The first block must have one row per subbasin feature, otherwise the saved file
                 ' is not used.
                 If Not lNumLue = lNumFeature Then
+                    SR.Close()
                     Return False
                 End If
                 For lline As Integer = 0 To lNumLue - 1
@@ -565,7 +566,8 @@ Partial Public Class frmLSPCBasins
     End Sub
 
     ''' <summary>
-    ''' When SUBBASIN is missing, it is added and filled from StreamLink per feature. CInt throws on
+    ''' When SUBBASIN is missing, it is added and filled from StreamLink per feature, or numbered
+    ''' 1..n in feature order when StreamLink is also missing. CInt throws on
     ''' a non-numeric value, and nothing here catches it.
     ''' </summary>
     Private Sub CheckIfHaveSubbasinField()
@@ -589,7 +591,7 @@ Partial Public Class frmLSPCBasins
             Dim n As Integer = NumFeatures(lSubbasinLayerIndx)
             For j As Integer = 1 To n
                 Logger.Progress("Assigning Subbasin from delineated basin", j, n)
-                Dim subBasinValue As String = FieldValue(lSubbasinLayerIndx, j - 1, lStreamLinkFieldIndex)
+                Dim subBasinValue As String = If(IsField(lSubbasinLayerIndx, "StreamLink"), FieldValue(lSubbasinLayerIndx, j - 1, lStreamLinkFieldIndex), j.ToString)
                 SetFeatureValue(lSubbasinLayerIndx, lSUBBASINFieldIndex, j - 1, CInt(subBasinValue))
             Next
         End If
