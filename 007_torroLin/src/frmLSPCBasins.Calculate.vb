@@ -56,6 +56,7 @@ Partial Public Class frmLSPCBasins
             ' Nothing means station assignment did not finish. The files from steps 1 and 2 remain
             ' on disk, but no setup file is written and isGISProcessDone stays False.
             If lstUniqueAirFiles Is Nothing Then
+                mnuCalculate.Enabled = True
                 Return False
             Else
                 'new-- for HSPF processing...
@@ -404,14 +405,14 @@ Partial Public Class frmLSPCBasins
         OpenFileDialog.CheckFileExists = True
         If OpenFileDialog.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
             txtDb.Text = OpenFileDialog.FileName
-        End If
 
-        ' These assignments run even when the dialog is cancelled. The project then takes whatever
-        ' path is already in the text box and is marked as not using the default database.
-        Project.ProjectDatabase = txtDb.Text
-        Project.UserDatabase = txtDb.Text
-        Project.isDefaultMDB = "NO"
-        ProjectDatabase = txtDb.Text
+            ' These assignments run only when a file is chosen. The project then takes that
+            ' path and is marked as not using the default database.
+            Project.ProjectDatabase = txtDb.Text
+            Project.UserDatabase = txtDb.Text
+            Project.isDefaultMDB = "NO"
+            ProjectDatabase = txtDb.Text
+        End If
 
         OpenFileDialog.Dispose()
         OpenFileDialog = Nothing
