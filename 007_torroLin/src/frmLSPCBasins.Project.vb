@@ -71,6 +71,7 @@ Partial Public Class frmLSPCBasins
             Dim errorText As String = "Cannot find " & pSrc & vbCrLf & vbCrLf
             errorText &= "Please request model from EvraRen."
             MessageBox.Show(errorText, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            LSPCProjectOpen = False
             Exit Sub
         Else
             ' A model already in the project folder is kept. File.Copy without overwrite would
@@ -151,9 +152,9 @@ Partial Public Class frmLSPCBasins
         If chkPS.CheckState = CheckState.Checked Then
             If Not txtDMRFile.Text Is Nothing Then
                 DMRFile = txtDMRFile.Text
+                WithPointSources = False
                 ReadDMRFile(txtDMRFile.Text)
-                WithPointSources = True
-                IsPCSProcessed = True
+                IsPCSProcessed = WithPointSources
                 Project.DMRFile = DMRFile
             Else
                 ErrMsg = "Please specify the Point Source DMR datafile!"
@@ -422,8 +423,8 @@ Partial Public Class frmLSPCBasins
 
     Private Sub LoadDefaultWQTable(ByRef aDataBaseName As String)
 
+        Dim aConnection As Data.Common.DbConnection = Nothing
         Try
-            Dim aConnection As Data.Common.DbConnection = Nothing
             Dim connectionString As String = "Provider=Microsoft.Jet.OLEDB.4.0; " & _
                     "Data Source=" & aDataBaseName
             ' A missing file raises an error that is shown by the handler below, instead of an OLE
@@ -464,6 +465,8 @@ Partial Public Class frmLSPCBasins
 
         Catch ex As Exception
             MessageBox.Show("Error connecting to default database!" & vbCrLf & vbCrLf & ex.Message & vbCrLf & vbCrLf & ex.StackTrace)
+        Finally
+            If aConnection IsNot Nothing Then aConnection.Close()
         End Try
 
     End Sub
@@ -547,7 +550,7 @@ Partial Public Class frmLSPCBasins
             tabWCS.SelectedTab = TabSubbasin
 
             If Not tabWCS.TabPages.Contains(TabSoilLULC) Then
-                tabWCS.TabPages.Remove(TabSoilLULC)
+                tabWCS.TabPages.Add(TabSoilLULC)
             End If
 
             If WithPointSources Then
