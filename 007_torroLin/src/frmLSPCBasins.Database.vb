@@ -218,6 +218,7 @@ Partial Public Class frmLSPCBasins
     ''' </summary>
     Public Function DeleteRecordsFromOtherTables(ByVal aDbCon As DbConnection) As Integer
         Dim cnt As Integer = 0
+        Dim transaction As OleDbTransaction = Nothing
 
         Try
             For table_ID As Integer = 1 To 7
@@ -229,7 +230,6 @@ Partial Public Class frmLSPCBasins
                 sqlstring.Append("Delete * From ")
                 sqlstring.Append(table_name.ToString())
 
-                Dim transaction As OleDbTransaction
                 transaction = aDbCon.BeginTransaction()
                 Dim cmd1 As New OleDbCommand
 
@@ -240,12 +240,17 @@ Partial Public Class frmLSPCBasins
                 cnt = cmd1.ExecuteNonQuery()
                 transaction.Commit()
                 transaction.Dispose()
+                transaction = Nothing
                 cmd1.Dispose()
                 sqlstring = Nothing
             Next
 
             Return cnt
         Catch ex As Exception
+            If transaction IsNot Nothing Then
+                transaction.Rollback()
+                transaction.Dispose()
+            End If
             MsgBox("Error deleting userlist tables! " & ex.Message & ", " & ex.Source & ", " & ex.StackTrace)
         Finally
 
@@ -260,13 +265,13 @@ Partial Public Class frmLSPCBasins
     ''' </summary>
     Public Function DeleteRecordsFromTable(ByVal aDbCon As DbConnection, ByVal aTableName As String) As Integer
         Dim cnt As Integer = 0
+        Dim transaction As OleDbTransaction = Nothing
         Try
             Dim sqlstring As New StringBuilder
             sqlstring = New StringBuilder
             sqlstring.Append("Delete * From ")
             sqlstring.Append(aTableName.ToString())
 
-            Dim transaction As OleDbTransaction
             transaction = aDbCon.BeginTransaction()
             Dim cmd1 As New OleDbCommand
 
@@ -277,10 +282,15 @@ Partial Public Class frmLSPCBasins
             cnt = cmd1.ExecuteNonQuery()
             transaction.Commit()
             transaction.Dispose()
+            transaction = Nothing
             cmd1.Dispose()
             sqlstring = Nothing
 
         Catch ex As Exception
+            If transaction IsNot Nothing Then
+                transaction.Rollback()
+                transaction.Dispose()
+            End If
             MsgBox(ex.Message & vbCrLf & ex.Source & vbCrLf & ex.StackTrace)
         Finally
 
@@ -502,12 +512,16 @@ Partial Public Class frmLSPCBasins
 
         Catch ex As Exception
             MsgBox("Error In Initialzing Default parameter tables!" & vbCrLf & ex.Message & vbCrLf & ex.StackTrace)
+            transaction.Rollback()
+            transaction.Dispose()
+            cmd1.Dispose()
+            Throw
         Finally
 
         End Try
 
-        ' The commit runs after the Try block, including after a caught error, so inserts finished
-        ' before an error are kept.
+        ' The commit runs after the Try block and is reached only when every statement
+        ' succeeded.
         transaction.Commit()
         transaction.Dispose()
         cmd1.Dispose()
