@@ -153,7 +153,11 @@ Partial Public Class frmLSPCBasins
             rowsaffected = cmd.ExecuteNonQuery
 
         Catch ex As Exception
+            trans.Rollback()
+            trans.Dispose()
+            cmd.Dispose()
             MsgBox("Error In Initialzing TMDL/Weather Multiplier tables!" & vbCrLf & ex.Message & vbCrLf & ex.StackTrace)
+            Throw
         Finally
         End Try
 
