@@ -163,7 +163,7 @@ Public Class clsTSPROC
         sw.WriteLine("  TIME_1 0:00:00")
         sw.WriteLine("  DATE_2 " & ed)
         sw.WriteLine("  TIME_2 12:00:00")
-        sw.WriteLine("END GET_SERIES_SSF")
+        sw.WriteLine("END REDUCE_TIME_SPAN")
         sw.WriteLine("START HYDROLOGIC_INDICES")
         sw.WriteLine("  CONTEXT ALL")
         sw.WriteLine("  SERIES_NAME " & sGage)
@@ -250,7 +250,7 @@ Public Class clsTSPROC
         sw.WriteLine("  TIME_1 " & stime)
         sw.WriteLine("  DATE_2 " & ed)
         sw.WriteLine("  TIME_2 " & stime)
-        sw.WriteLine("END GET_SERIES_SSF")
+        sw.WriteLine("END REDUCE_TIME_SPAN")
         sw.WriteLine("START GET_SERIES_SSF")
         sw.WriteLine("  CONTEXT ALL")
         sw.WriteLine("  FILE " & usgSSF)
@@ -265,7 +265,7 @@ Public Class clsTSPROC
         sw.WriteLine("  TIME_1 " & stime)
         sw.WriteLine("  DATE_2 " & ed)
         sw.WriteLine("  TIME_2 " & stime)
-        sw.WriteLine("END GET_SERIES_SSF")
+        sw.WriteLine("END REDUCE_TIME_SPAN")
         ' Observed flow is moved onto the simulated time stamps so SERIES_COMPARE pairs like
         ' points.
         sw.WriteLine("START NEW_TIME_BASE")
