@@ -168,7 +168,7 @@ Public Class clsDB
         Dim ex_path As String = Path.Combine(appFolder, LSPCExeModel)
         Dim myProcess As New Process()
         myProcess.StartInfo.FileName = ex_path
-        myProcess.StartInfo.Arguments = ProjectDatabase
+        myProcess.StartInfo.Arguments = """" & ProjectDatabase & """"
         myProcess.Start()
     End Sub
 
