@@ -117,6 +117,7 @@ Class clsLanduseOut
                 If S.Contains("TT Label") Then
                     Do
                         S = srInFile.ReadLine
+                        If S Is Nothing Then Exit Do
                         Dim parts() As String = S.Split(New Char() {" "c})
                         ' A line with no single space splits into one part and ends the field
                         ' list, and so does a blank line.
@@ -126,9 +127,8 @@ Class clsLanduseOut
                     Loop
                 End If
             Loop Until srInFile.EndOfStream
-            ' numfld is only set once the whole file has been read. If the file ends inside
-            ' the field list, ReadLine returns Nothing, Contains or Split throws, and numfld
-            ' stays 0.
+            ' numfld is only set once the whole file has been read. A field list that runs to
+            ' the end of the file ends the count there.
             numfld = fldCount
             Debug.WriteLine("Numflds=" & numfld.ToString)
             srInFile.Close()
