@@ -356,7 +356,7 @@ Partial Public Class frmCalib
                 pListObs = Nothing
                 pListSim = Nothing
             Catch exTS As Exception
-                Windows.Forms.MessageBox.Show("Error in generating annual flow correlation time plot!\r\n" & exTS.Message & "\r\n" & exTS.StackTrace)
+                Windows.Forms.MessageBox.Show("Error in generating annual flow correlation time plot!" & vbCrLf & exTS.Message & vbCrLf & exTS.StackTrace)
             End Try
 
             cboAlpha.SelectedIndex = 0
@@ -371,14 +371,14 @@ Partial Public Class frmCalib
                 Try
                     GenerateSubbasinSummary()
                 Catch ex As Exception
-                    Windows.Forms.MessageBox.Show("Error in generating subbasin summary ...\r\n\r\n" & ex.Message & "\r\n\r\n" & ex.StackTrace)
+                    Windows.Forms.MessageBox.Show("Error in generating subbasin summary ..." & vbCrLf & vbCrLf & ex.Message & vbCrLf & vbCrLf & ex.StackTrace)
                 End Try
             End If
             Try
                 Debug.WriteLine("Executig GenerateLanduseStreamSummary...")
                 GenerateLanduseStreamSummary()
             Catch ex As Exception
-                Windows.Forms.MessageBox.Show("Error in generating landuse summary ...\r\n\r\n" & ex.Message & "\r\n\r\n" & ex.StackTrace)
+                Windows.Forms.MessageBox.Show("Error in generating landuse summary ..." & vbCrLf & vbCrLf & ex.Message & vbCrLf & vbCrLf & ex.StackTrace)
             End Try
             tabCtl.SelectedTab = tabPageSeries
             Windows.Forms.Cursor.Current = Cursors.Default
@@ -426,7 +426,7 @@ Partial Public Class frmCalib
             pListUCL = Nothing
             pListSim = Nothing
         Catch ex As Exception
-            Windows.Forms.MessageBox.Show("Error in generating annual flow durations!\r\n" & ex.Message & "\r\n" & ex.StackTrace)
+            Windows.Forms.MessageBox.Show("Error in generating annual flow durations!" & vbCrLf & ex.Message & vbCrLf & ex.StackTrace)
         End Try
     End Sub
 

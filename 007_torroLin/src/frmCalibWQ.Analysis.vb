@@ -116,7 +116,7 @@ Partial Public Class frmCalibWQ
                     End If
                     UpdateLabel("Ready ...")
                 Catch ex As Exception
-                    MessageBox.Show("Error running loadest for " & strRunNo & "!\r\n\r\n" & vbCrLf & ex.Message & vbCrLf & ex.StackTrace)
+                    MessageBox.Show("Error running loadest for " & strRunNo & "!" & vbCrLf & vbCrLf & vbCrLf & ex.Message & vbCrLf & ex.StackTrace)
                 End Try
                 Cursor.Current = Cursors.Default
             Next
@@ -124,7 +124,7 @@ Partial Public Class frmCalibWQ
             Cursor.Current = Cursors.Default
             UpdateLabel("Ready ...")
         Catch ex As Exception
-            MessageBox.Show("Error executing Loadest for " & strRunNo & "\r\n\r\n" & ex.Message & "\r\n\r\n" & ex.StackTrace)
+            MessageBox.Show("Error executing Loadest for " & strRunNo & vbCrLf & vbCrLf & ex.Message & vbCrLf & vbCrLf & ex.StackTrace)
         End Try
 
 
