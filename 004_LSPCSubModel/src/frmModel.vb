@@ -146,6 +146,7 @@ Public Class frmModel
             lblDB.Text = LSPCdb
             btnSubmodel.Enabled = True
         Else
+            OpenFileDialog1.Dispose()
             Exit Sub
         End If
 
@@ -180,6 +181,7 @@ Public Class frmModel
                 System.IO.File.Copy(LSPCdb, LSPCnewDB)
 
             Else
+                SaveFileDialog1.Dispose()
                 Exit Sub
             End If
 

@@ -134,6 +134,7 @@ Partial Public Class frmCalib
             LSPCSubbasinLayer = txtClicked.Text
 
         Else
+            openLayer.Dispose()
             Exit Sub
         End If
         openLayer.Dispose()
@@ -304,6 +305,7 @@ Partial Public Class frmCalib
             NWISwdmFile = lblClicked.Text
 
         Else
+            openFlowWDM.Dispose()
             Exit Sub
         End If
 
@@ -551,6 +553,7 @@ Partial Public Class frmCalib
         If (openCal.ShowDialog(Me) = Windows.Forms.DialogResult.OK) Then
             LSPCCalibFile = openCal.FileName
         Else
+            openCal.Dispose()
             Exit Sub
         End If
         openCal.Dispose()

@@ -433,7 +433,7 @@ Partial Public Class frmCalib
                     .ValidateNames = True,
                     .CheckFileExists = True
                     }
-        If ctlOpen.ShowDialog(Me) <> DialogResult.OK Then Exit Sub
+        If ctlOpen.ShowDialog(Me) <> DialogResult.OK Then ctlOpen.Dispose() : Exit Sub
         txtbox1.Text = ctlOpen.FileName
         LSPCInpFile = txtbox1.Text
         ctlOpen.Dispose()

@@ -127,6 +127,7 @@ Partial Public Class frmCalibWQ
             WQObsFile = txtOWFile.Text
         Else
             ' On cancel the previously loaded observed file and grid are kept unchanged.
+            ofd.Dispose()
             Exit Sub
         End If
         ofd.Dispose()

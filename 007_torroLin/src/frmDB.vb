@@ -72,7 +72,7 @@ Public Class frmDB
             .CheckFileExists = True
         }
         If Not String.IsNullOrEmpty(GisUtil.ProjectFileName) Then ofd.InitialDirectory = IO.Path.GetDirectoryName(GisUtil.ProjectFileName)
-        If ofd.ShowDialog(Me) <> DialogResult.OK Then Exit Sub
+        If ofd.ShowDialog(Me) <> DialogResult.OK Then ofd.Dispose() : Exit Sub
         Try
             If mDB IsNot Nothing Then mDB.CloseDatabase()
             mDB = New clsDataBase(ofd.FileName)

@@ -73,7 +73,7 @@ Partial Public Class frmModelCompare
             .RestoreDirectory = True,
             .CheckFileExists = True
         }
-        If ofd.ShowDialog(Me) <> DialogResult.OK Then Exit Sub
+        If ofd.ShowDialog(Me) <> DialogResult.OK Then ofd.Dispose() : Exit Sub
         Dim inpFile As String = ofd.FileName
         ofd.Dispose()
 
