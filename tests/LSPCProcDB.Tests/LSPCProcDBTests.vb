@@ -186,6 +186,22 @@ Public Class LSPCProcDBTests
     End Sub
 
     <Fact>
+    Public Sub UploadOfASetupFileWithABlankLineAfterTheDatabaseLineFillsTheTables()
+        Dim dir As String = NewProject()
+        Dim db As String = Path.Combine(dir, "model.mdb")
+        Dim setup As String = WriteSetup(dir, db)
+        Dim lines As List(Of String) = File.ReadAllLines(setup).ToList()
+        lines.Insert(1, "")
+        File.WriteAllLines(setup, lines)
+        Dim exited As Boolean
+        Dim dialogs As List(Of String) = RunBatch(setup, exited)
+
+        Assert.True(exited)
+        Assert.Equal({""}, dialogs)                      ' "Uploaded Tables To <database>" only
+        Assert.Equal({"3"}, Query(db, "SELECT COUNT(*) FROM Landuse"))
+    End Sub
+
+    <Fact>
     Public Sub UploadIntoAMissingDatabaseIsReportedAsAnError()
         Dim dir As String = NewProject()
         Dim db As String = Path.Combine(dir, "missing.mdb")
