@@ -148,7 +148,7 @@ Partial Public Class frmLSPCBasins
 
 #End Region
 
-#Region "Calculate, upload and weather steps (issues of those jobs)"
+#Region "Calculate, upload and weather steps"
 
     ''' <summary>
     ''' Sets the model's counts and ID lists from the data set: the subbasins of table 0 (in feature

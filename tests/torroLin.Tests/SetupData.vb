@@ -3,7 +3,7 @@ Imports System.IO
 Imports System.Text
 
 ''' <summary>
-''' The data of a small project for the Calculate step (issue 8), in UTM zone 17N metres: two square
+''' The data of a small project for the Calculate step, in UTM zone 17N metres: two square
 ''' subbasins side by side (1 west, 2 east, 1 km each), a Taudem stream layer (reach 1 flows into reach 2,
 ''' the outlet), an elevation grid (GeoTIFF, metres, falling 5 m per 100 m eastwards), a cataloging-unit
 ''' layer (the projection of the station layer), the land use, impervious and soil layers that part 005

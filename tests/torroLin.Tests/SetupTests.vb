@@ -4,7 +4,7 @@ Imports System.Threading
 Imports Xunit
 
 ''' <summary>
-''' Issue 8: the project form's Calculate step on a small project (SetupData) in the host stand-in writes the
+''' The project form's Calculate step on a small project (SetupData) in the host stand-in writes the
 ''' setup file (.lspc) with the model tables, adds the LSPCSubbasins and LSPCReaches layers and the GIS report;
 ''' Upload runs part 002 (LSPCProcDB.exe) on it and the project database holds the tables; Write Input starts
 ''' the model on the database. The host runs in an application domain of its own, driven by a thread there.
@@ -191,7 +191,7 @@ Public Class SetupTests
         Later(Sub() item("mnuProject").PerformClick())
         WaitFor(Function() If(NoMessage("creating the project") AndAlso item("mnuProject").Visible, Nothing, frm), "the project to be created")
 
-        ' the weather files, as written before (Write Air Files, issue 9)
+        ' the weather files, as written before (Write Air Files)
         For Each air As String In AirFiles(data(4))
             File.WriteAllText(Path.Combine(Path.GetDirectoryName(data(0)), "Weather", air), "1    LSPC METEOROLOGICAL DATA FILE" & vbLf)
         Next

@@ -5,7 +5,7 @@ Imports System.Threading
 Imports Xunit
 
 ''' <summary>
-''' Issue 9: the weather (.air) files of a project, written from the project form's "Write Air Files" menu in
+''' The weather (.air) files of a project, written from the project form's "Write Air Files" menu in
 ''' the host: from a WDM file through the weather writer (WeatherProc\LSPCWriteAir.exe), through HSPF
 ''' (Plugins\LSPC\WinHspfLt.exe) when that writer is not installed, and from text files (frmImportWea). The
 ''' air file names are the ones the station assignment of the Calculate step hands over.
