@@ -449,11 +449,11 @@ Partial Public Class frmCalibWQ
                 aList.Add(Me.tblCompare.Rows(n).Item(0).ToString) 'date
                 aList.Add(Me.tblCompare.Rows(n).Item(1).ToString) 'USGS Q, cfs
                 aList.Add(Me.tblCompare.Rows(n).Item(2).ToString) 'LSPC Q, cfs
-                aList.Add(Me.tblCompare.Rows(n).Item(3).ToString) 'Area Ratio
+                aList.Add(Me.tblCompare.Rows(n).Item(3).ToString) 'first observed value
                 ' For n dictWQMap entries the header has 3 + 2n columns, and each row gives 4
                 ' fixed cells plus items 4 to 2n + 2. With n = 2 that is 3 + 4 = 7 headers and 4 +
-                ' 3 = 7 cells, so Area Ratio in item 3 fills a value slot and the last item read
-                ' is 2n + 2.
+                ' 3 = 7 cells, item 3 being the first mapping's observed value, so the last item
+                ' read is 2n + 2.
                 For c As Integer = 4 To tncolumns + 2
                     aList.Add(Me.tblCompare.Rows(n).Item(c).ToString)
                 Next
@@ -488,7 +488,7 @@ Partial Public Class frmCalibWQ
                 aList.Add(Me.tblCompareLoad.Rows(n).Item(0).ToString) 'date
                 aList.Add(Me.tblCompareLoad.Rows(n).Item(1).ToString) 'USGS Q, cfs
                 aList.Add(Me.tblCompareLoad.Rows(n).Item(2).ToString) 'LSPC Q, cfs
-                aList.Add(Me.tblCompareLoad.Rows(n).Item(3).ToString) 'Area Ratio
+                aList.Add(Me.tblCompareLoad.Rows(n).Item(3).ToString) 'first observed value
                 ' Same column count as the concentration table: with n = 2 mappings, 4 fixed cells
                 ' plus items 4 to 6 match the 7 headers.
                 For c As Integer = 4 To tncolumns + 2
