@@ -577,7 +577,8 @@ Partial Public Class frmLSPCBasins
         Dim nSubbasins As Integer = NumFeatures(lSubbasinLayerIndx)
         Dim lStreamLinkFieldIndex As Integer
         Dim lSUBBASINFieldIndex As Integer
-        If IsField(lSubbasinLayerIndx, "StreamLink") Then
+        Dim lHasStreamLink As Boolean = IsField(lSubbasinLayerIndx, "StreamLink")
+        If lHasStreamLink Then
             'subbasins come from the automatic delineation
             lStreamLinkFieldIndex = FieldIndex(lSubbasinLayerIndx, "StreamLink")
             Logger.Status("Subbasins auto delineated Import Taudem routines ...")
@@ -591,7 +592,7 @@ Partial Public Class frmLSPCBasins
             Dim n As Integer = NumFeatures(lSubbasinLayerIndx)
             For j As Integer = 1 To n
                 Logger.Progress("Assigning Subbasin from delineated basin", j, n)
-                Dim subBasinValue As String = If(IsField(lSubbasinLayerIndx, "StreamLink"), FieldValue(lSubbasinLayerIndx, j - 1, lStreamLinkFieldIndex), j.ToString)
+                Dim subBasinValue As String = If(lHasStreamLink, FieldValue(lSubbasinLayerIndx, j - 1, lStreamLinkFieldIndex), j.ToString)
                 SetFeatureValue(lSubbasinLayerIndx, lSUBBASINFieldIndex, j - 1, CInt(subBasinValue))
             Next
         End If
