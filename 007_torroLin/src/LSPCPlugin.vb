@@ -43,7 +43,7 @@ Public Class LSPCPlugin
                 Dim projectFile As String = PickProjectFile()
                 If String.IsNullOrEmpty(projectFile) Then Exit Sub
                 WCSForm = New frmLSPCBasins(pMapWin, projectFile, Not File.Exists(projectFile))
-                If Not WCSForm.IsDisposed Then WCSForm.Show()
+                WCSForm.Show()
             Case "mnuLSPCCalib"
                 handled = True
                 pHydroForm = New frmCalib(pMapWin)
