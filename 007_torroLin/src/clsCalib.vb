@@ -66,7 +66,7 @@ Public Class clsIniCalib
             fileCalibration = Nothing
             Return True
         Catch ex As Exception
-            If fileCalibration IsNot Nothing Then fileCalibration.Close()
+            fileCalibration.Close()
             MessageBox.Show("Error reading calibration input file!")
             Return False
         End Try
