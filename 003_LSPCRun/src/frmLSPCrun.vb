@@ -150,6 +150,8 @@ Public Class frmLSPCrun
 
     End Sub
     Private Sub RunModel(ByVal inputFile As String)
+        ' A start that fails leaves no process id for CheckRunningModel to wait on.
+        ProcID = 0
         Try
             Dim procLSPC As New Process
             With procLSPC.StartInfo
@@ -176,7 +178,7 @@ Public Class frmLSPCrun
             Debug.WriteLine("Process ID =" & ProcID.ToString)
             Debug.WriteLine("WindowStyle = " & procLSPC.StartInfo.WindowStyle.ToString)
 
-        Catch ex As ApplicationException
+        Catch ex As Exception
             MessageBox.Show("Error in running LSPC Model!\r\n\r\n" + ex.Message + ex.StackTrace)
         End Try
 
@@ -185,13 +187,13 @@ Public Class frmLSPCrun
 
     ''' <summary>
     ''' This polls the whole process list with no delay or timeout. It returns once a matching
-    ''' name is seen, or at once when the started model is no longer listed.
+    ''' name is seen, or at once when no model started or the started model is no longer listed.
     ''' </summary>
     Private Sub CheckRunningModel()
         Dim modelRunning As Boolean = False
         Do Until modelRunning
             Dim processlist() As Process = Process.GetProcesses()
-            If Not processlist.Any(Function(p) p.Id = ProcID) Then Return
+            If ProcID = 0 OrElse Not processlist.Any(Function(p) p.Id = ProcID) Then Return
             For Each theprocess As Process In processlist
                 Try
                     Debug.WriteLine("Process name = " & theprocess.ProcessName)

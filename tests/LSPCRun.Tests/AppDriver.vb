@@ -21,6 +21,11 @@ Public Class AppDriver
     End Function
 
     Public Shared Sub Run(script As String, ParamArray data() As String)
+        RunFrom(OutDir(), script, data)
+    End Sub
+
+    ''' <summary>Runs the LSPCRun.exe of the given folder (a copy without the model engine beside it).</summary>
+    Public Shared Sub RunFrom(folder As String, script As String, ParamArray data() As String)
         Dim domain As AppDomain = AppDomain.CreateDomain("LSPCRun-" & script, Nothing, AppDomain.CurrentDomain.SetupInformation)
         domain.SetData("script", script)
         domain.SetData("data", data)
@@ -28,7 +33,7 @@ Public Class AppDriver
         Dim failed As Exception = Nothing
         Dim app As New Thread(Sub()
                                   Try
-                                      domain.ExecuteAssembly(Path.Combine(OutDir(), "LSPCRun.exe"))
+                                      domain.ExecuteAssembly(Path.Combine(folder, "LSPCRun.exe"))
                                   Catch ex As Exception
                                       failed = ex
                                   End Try

@@ -131,4 +131,25 @@ Public Class LSPCRunTests
             If run = 1 Then File.Delete(Path.Combine(chosen, "101.out"))
         Next
     End Sub
+
+    ' ---- run with the model engine missing: the error is shown, and the window goes on working
+    <Fact>
+    Public Sub RunWithoutTheEngineShowsTheError()
+        Dim dir As String = NewFolder()
+        WriteInput(dir, "a.inp", Path.Combine(dir, "outA") & "/")
+        For Each f As String In {"LSPCRun.exe", "LSPCRun.exe.config"}
+            File.Copy(Path.Combine(AppDriver.OutDir(), f), Path.Combine(dir, f))
+        Next
+        AppDriver.RunFrom(dir, NameOf(NoEngineScript), dir)
+        Assert.False(Directory.Exists(Path.Combine(dir, "outA")))
+        Directory.Delete(dir, True)
+    End Sub
+
+    Public Shared Sub NoEngineScript()
+        AppDriver.Later(Sub() AppDriver.Click("btnAdd"))
+        AppDriver.AnswerOpenFile(Path.Combine(AppDriver.Data(0), "a.inp"))
+        AppDriver.Later(Sub() AppDriver.Click("btnRun"))
+        AppDriver.AnswerMessage()
+        Assert.Single(AppDriver.Rows())
+    End Sub
 End Class
