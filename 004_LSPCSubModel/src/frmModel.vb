@@ -172,9 +172,10 @@ Public Class frmModel
             If SaveFileDialog1.ShowDialog(Me) = System.Windows.Forms.DialogResult.OK Then
                 LSPCnewDB = SaveFileDialog1.FileName
                 lblSubmodel.Text = LSPCnewDB
-                If (System.IO.File.Exists(LSPCnewDB)) Then
+                If (System.IO.File.Exists(LSPCnewDB)) AndAlso Not String.Equals(Path.GetFullPath(LSPCnewDB), Path.GetFullPath(LSPCdb), StringComparison.OrdinalIgnoreCase) Then
                     ' File.Copy without overwrite fails when the target exists, so an existing
-                    ' file at the chosen path is deleted first.
+                    ' file at the chosen path is deleted first. The source database itself is kept,
+                    ' and copying it onto itself fails.
                     System.IO.File.Delete(LSPCnewDB)
                 End If
 
@@ -189,7 +190,8 @@ Public Class frmModel
             SaveFileDialog1 = Nothing
 
         Catch ex As Exception
-
+            MessageBox.Show("Error in creating submodel database!" & vbCrLf & ex.Message)
+            Exit Sub
         End Try
 
         WriteLog("Submodel Database is " & LSPCnewDB)

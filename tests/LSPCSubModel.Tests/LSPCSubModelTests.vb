@@ -106,6 +106,19 @@ Public Class LSPCSubModelTests
 
             Later(Sub() Ctl(Of Button)(MainForm, "btnOpen").PerformClick())
             AnswerFileDialog(data(0), "Open")
+            ' the source database itself picked as the copy (and replacing it confirmed): the copy fails, says so,
+            ' and the source stays
+            Later(Sub() Ctl(Of Button)(MainForm, "btnSubmodel").PerformClick())
+            Dim d As Form = Dialog("the file dialog")
+            UI(Sub() d.Controls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = data(0))
+            Later(Sub() Ctl(Of Button)(d, text:="Save").PerformClick())
+            For Each question As String In {"overwrite it?", "the error"}
+                Dim asked As Form = WaitFor(Function() Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f IsNot MainForm AndAlso f IsNot d AndAlso f.Visible AndAlso
+                                                                                                            Ctl(Of Button)(f, text:="OK") IsNot Nothing), "a message box: " & question)
+                Later(Sub() Ctl(Of Button)(asked, text:="OK").PerformClick())
+                WaitFor(Function() If(asked.Visible, Nothing, asked), "the message box to close")
+            Next
+            Assert.True(File.Exists(data(0)))
             Later(Sub() Ctl(Of Button)(MainForm, "btnSubmodel").PerformClick())
             AnswerFileDialog(data(1).Replace(".mdb", "1.mdb"), "Save")
 
