@@ -217,8 +217,10 @@ Public Class clsDB
                 cmd.Dispose()
                 sql = Nothing
             Catch ex As Exception
+                tran.Rollback()
                 MsgBox(ex.Message & vbCrLf & ex.Source & vbCrLf & ex.StackTrace)
                 fMain.Close()
+                Return -1
             End Try
         Catch ex As Exception
             MsgBox(ex.Message & vbCrLf & ex.Source & vbCrLf & ex.StackTrace)
