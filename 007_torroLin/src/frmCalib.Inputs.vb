@@ -320,7 +320,7 @@ Partial Public Class frmCalib
         If File.Exists(NWISwdmFile) Then
             GetWDMFlowAttributes(NWISwdmFile)
         End If
-        cboGage.SelectedIndex = 0
+        If cboGage.Items.Count > 0 Then cboGage.SelectedIndex = 0
 
     End Sub
 

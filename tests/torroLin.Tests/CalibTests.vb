@@ -231,6 +231,21 @@ Public Class CalibTests
                Member(Of CheckBox)(frm, "chkStream").Checked = True
            End Sub)
         If data(0) = "text" Then
+            ' a WDM file whose one gage ends before the model starts offers no gage, and the form goes on working
+            Dim wdm As String = Path.Combine(Path.GetDirectoryName(data(1)), "flow.wdm")
+            File.WriteAllLines(wdm, {"DSN 1", "StaId: 02329600", "Constituent: FLOW", "DATA", "2004-12-01 00:00 5.0", "END"})
+            Dim failed As String = "the click did not end"
+            UI(Sub() Member(Of RadioButton)(frm, "optWDM").Checked = True)
+            Later(Sub()
+                      Try
+                          Member(Of Button)(frm, "btnWDM").PerformClick()
+                          failed = Nothing
+                      Catch ex As Exception
+                          failed = ex.ToString()
+                      End Try
+                  End Sub)
+            AnswerFileDialog(wdm)
+            Assert.Equal({Nothing, "0"}, UI(Function() {failed, CStr(Member(Of ComboBox)(frm, "cboGage").Items.Count)}))
             UI(Sub() Member(Of RadioButton)(frm, "optText").Checked = True)
             Later(Sub() Member(Of Button)(frm, "btnImportNWIS").PerformClick())
             AnswerFileDialog(data(2))
