@@ -113,7 +113,7 @@ Public Class clsRStatsTest
         Debug.WriteLine("Reading script results ...")
 
         ' R prints p-values either as "p-value = 0.03" or as "p-value < 2.2e-16", so both
-        ' characters act as separators.
+        ' characters act as separators. R writes a point as the decimal separator in any culture.
         Dim delim As Char() = {"=", "<"}
         Dim tmpstr As String = String.Empty
         Dim delstr As String()
@@ -134,7 +134,7 @@ Public Class clsRStatsTest
                     Debug.WriteLine("str0=" & delstr(0) & ", str" & "1=" & delstr(1))
 
                     If (Not delstr(1).Contains("NA")) Then
-                        pval = CDbl(delstr(1))
+                        pval = Double.Parse(delstr(1), Globalization.CultureInfo.InvariantCulture)
                         lstPVAL.Add(CheckPValue(pval))
                     Else
                         lstPVAL.Add("NA")
@@ -146,7 +146,7 @@ Public Class clsRStatsTest
                     delstr = linestr(2).Split(delim)
 
                     If (Not delstr(1).Contains("NA")) Then
-                        pval = CDbl(delstr(1))
+                        pval = Double.Parse(delstr(1), Globalization.CultureInfo.InvariantCulture)
                         lstPVAL.Add(CheckPValue(pval))
                     Else
                         lstPVAL.Add("NA")
