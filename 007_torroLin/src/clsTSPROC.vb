@@ -387,7 +387,7 @@ Public Class clsTSPROC
         Dim sw As New StreamWriter(batchFile)
         ' Console output is not shown, so tsproc errors show only as missing output files or files
         ' left from an earlier run.
-        sw.WriteLine(tsprocExe & " < " & inFile & " > nul")
+        sw.WriteLine("""" & tsprocExe & """ < """ & inFile & """ > nul")
         sw.Close()
         sw.Dispose()
 
