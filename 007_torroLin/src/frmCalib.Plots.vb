@@ -306,8 +306,8 @@ Partial Public Class frmCalib
             USGSGage = aFile.GetKeyText("HYDCalib", "USGSGage", "02328522")
             ' CDbl follows the current culture, so the decimal separator in the file must match
             ' it.
-            AreaRatio = CDbl(aFile.GetKeyText("HYDCalib", "AreaRatio", "1.0"))
-            Alpha = CDbl(aFile.GetKeyText("HYDCalib", "Alpha", "0.95"))
+            AreaRatio = CDbl(aFile.GetKeyText("HYDCalib", "AreaRatio", (1.0).ToString))
+            Alpha = CDbl(aFile.GetKeyText("HYDCalib", "Alpha", (0.95).ToString))
         Catch
             Return
         Finally

@@ -191,7 +191,7 @@ Partial Public Class frmCalib
     ''' </summary>
     Private Sub txtAlpha_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles txtAlpha.Validating
         If Not IsNumeric(txtAlpha.Text) Then
-            txtAlpha.Text = "0.95"
+            txtAlpha.Text = (0.95).ToString
             Alpha = Convert.ToDouble(txtAlpha.Text)
         Else
             If Convert.ToDouble(txtAlpha.Text) >= 1 Then
@@ -209,7 +209,7 @@ Partial Public Class frmCalib
 
     Private Sub txtRatio_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles txtRatio.Validating
         If Not IsNumeric(txtRatio.Text) Then
-            txtRatio.Text = "1.0"
+            txtRatio.Text = (1.0).ToString("0.0")
             AreaRatio = Convert.ToDouble(txtRatio.Text)
         End If
     End Sub
@@ -222,7 +222,7 @@ Partial Public Class frmCalib
         If IsNumeric(txtRatio.Text) Then
             AreaRatio = Convert.ToDouble(txtRatio.Text)
         Else
-            txtRatio.Text = "1.0"
+            txtRatio.Text = (1.0).ToString("0.0")
         End If
         If CheckControls() Then
             mnuGenerate.Enabled = True
@@ -555,16 +555,16 @@ Partial Public Class frmCalib
     Private Sub txtAlpha_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles txtAlpha.TextChanged
         If IsNumeric(txtAlpha.Text) Then
             If Convert.ToDouble(txtAlpha.Text) > 1 Then
-                txtAlpha.Text = "0.95"
+                txtAlpha.Text = (0.95).ToString
                 Alpha = Convert.ToDouble(txtAlpha.Text)
             ElseIf Convert.ToDouble(txtAlpha.Text) <= 0 Then
-                txtAlpha.Text = "0.95"
+                txtAlpha.Text = (0.95).ToString
                 Alpha = Convert.ToDouble(txtAlpha.Text)
             Else
                 Alpha = Convert.ToDouble(txtAlpha.Text)
             End If
         Else
-            txtAlpha.Text = "0.95"
+            txtAlpha.Text = (0.95).ToString
             Alpha = Convert.ToDouble(txtAlpha.Text)
         End If
     End Sub

@@ -316,8 +316,8 @@ Partial Public Class frmCalib
         mnuGenerate.Enabled = False
         mnuReport.Enabled = False
 
-        txtAlpha.Text = "0.95"
-        txtRatio.Text = "1.0"
+        txtAlpha.Text = (0.95).ToString
+        txtRatio.Text = (1.0).ToString("0.0")
         ' Alpha and AreaRatio are parsed from the defaults just written, so the fields hold the
         ' same values as the text boxes.
         Alpha = Convert.ToDouble(txtAlpha.Text)

@@ -461,7 +461,7 @@ Partial Public Class frmCalibWQ
         endDateLSPC.Value = ThisDateTime
         mnuAnalysis.Enabled = False             'disable both solubility and watershed analysis
         mnuLoad.Enabled = False                 'disable generate loading statistics and plots
-        txtRatio.Text = "1.0"
+        txtRatio.Text = (1.0).ToString("0.0")
         ' The area ratio starts at 1.0, matching the text box.
         AreaRatio = Convert.ToDouble(txtRatio.Text)
 

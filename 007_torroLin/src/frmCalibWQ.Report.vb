@@ -549,7 +549,7 @@ Partial Public Class frmCalibWQ
             USGSGage = BasinIni.GetKeyText("WQCalib", "USGSGage", "02328522")
             ' CDbl reads with the current culture, the same one ToString uses in IniSave, so the
             ' saved ratio reads back.
-            AreaRatio = CDbl(BasinIni.GetKeyText("WQCalib", "AreaRatio", "1.0"))
+            AreaRatio = CDbl(BasinIni.GetKeyText("WQCalib", "AreaRatio", (1.0).ToString))
 
         Catch
             ' Any read or conversion error leaves before the boxes are filled, so the form keeps
