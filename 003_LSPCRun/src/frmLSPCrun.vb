@@ -179,7 +179,7 @@ Public Class frmLSPCrun
             Debug.WriteLine("WindowStyle = " & procLSPC.StartInfo.WindowStyle.ToString)
 
         Catch ex As Exception
-            MessageBox.Show("Error in running LSPC Model!\r\n\r\n" + ex.Message + ex.StackTrace)
+            MessageBox.Show("Error in running LSPC Model!" + vbCrLf + vbCrLf + ex.Message + ex.StackTrace)
         End Try
 
 
@@ -247,7 +247,7 @@ Public Class frmLSPCrun
                 lstInputFile.Add(CType(row.Cells(0).Value, String))
             Next
         Catch ex As Exception
-            MessageBox.Show("Error in removing input file(s)!\r\n\r\n" + ex.Message + ex.StackTrace)
+            MessageBox.Show("Error in removing input file(s)!" + vbCrLf + vbCrLf + ex.Message + ex.StackTrace)
         End Try
         ' Rebinding forces the grid to redraw from the table.
         dgvInput.DataSource = Nothing
@@ -262,7 +262,7 @@ Public Class frmLSPCrun
             lstInputFile.Clear()
             lstOutFolder.Clear()
         Catch ex As Exception
-            MessageBox.Show("Error in removing input file(s)!\r\n\r\n" + ex.Message + ex.StackTrace)
+            MessageBox.Show("Error in removing input file(s)!" + vbCrLf + vbCrLf + ex.Message + ex.StackTrace)
         End Try
 
         dgvInput.DataSource = Nothing
