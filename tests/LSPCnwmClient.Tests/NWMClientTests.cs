@@ -247,7 +247,7 @@ namespace LSPCnwmClient.Tests
 
             // the client's error MessageBox is answered with Enter
             int code = RunClient(ini, () =>
-                Assert.Equal(0, RunTool("xdotool", "search --sync --name \"^Error!$\" windowfocus --sync key Return")));
+                Assert.Equal(0, RunTool("xdotool", "search --sync --name \"^Error!$\" key --window %1 Return")));
 
             Assert.Equal(1, code);
             Assert.Equal(new[] { "nwm.ini" }, Directory.GetFiles(Path.GetDirectoryName(ini)).Select(Path.GetFileName));
