@@ -518,6 +518,7 @@ Friend Class clsLSPCWQ
                    ByVal _BOD As String, ByVal _TN As String, ByVal _TP As String, ByVal _TMP As String, ByVal _DOX As String)
         ' The numeric suffixes follow the argument order: 1 is BOD, 2 is TN, 3 is TP, for both
         ' concentrations and loads.
+        WQDate = _Date
         CONC1 = _BOD
         CONC2 = _TN
         CONC3 = _TP
