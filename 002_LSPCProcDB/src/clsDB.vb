@@ -3,6 +3,7 @@ Option Explicit On
 Imports System.IO
 Imports System.Data.OleDb
 Imports System.Text
+Imports System.Globalization
 
 
 Public Class clsDB
@@ -180,14 +181,14 @@ Public Class clsDB
             'sequence through the dictionary - delete the records from each table
             For Each tbl As String In dictTblName.Keys
                 recsDeleted = DeleteRecordsFromTable(tbl)
+                If recsDeleted < 0 Then
+                    Return False
+                End If
                 Dim msg As String = "Deleted " & recsDeleted.ToString & " records from " & tbl
                 WriteLog(msg)
                 WriteStatus(msg)
                 tableCount += 1
             Next
-            If recsDeleted < 0 Then
-                Return False
-            End If
         Catch ex As Exception
             MsgBox(ex.Message & vbCrLf & ex.Source & vbCrLf & ex.StackTrace)
             fMain.Close()
@@ -257,7 +258,7 @@ Public Class clsDB
                             sql.Append(CInt(fields(0)) & ",")
                             sql.Append(CInt(fields(1)) & ",")
                             sql.Append(fields(2).ToString + ",")
-                            sql.Append(CSng(fields(3)) & ")")
+                            sql.Append(Single.Parse(fields(3), CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture) & ")")
                             cmd.CommandText = sql.ToString()
                             Dim recdsAffected As Integer = cmd.ExecuteNonQuery()
                             recs_uploaded += recdsAffected
@@ -299,8 +300,8 @@ Public Class clsDB
                             sql.Append(fields(1).ToString + ",") 'description
                             sql.Append(CInt(fields(2)) & ",") 'LUCODE
                             sql.Append(fields(3).ToString + ",") 'LUDESC
-                            sql.Append(CSng(fields(4)) & ",") 'LU_PCT
-                            sql.Append(CSng(fields(5)) & ")") 'PERIMP
+                            sql.Append(Single.Parse(fields(4), CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture) & ",") 'LU_PCT
+                            sql.Append(Single.Parse(fields(5), CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture) & ")") 'PERIMP
                             cmd.CommandText = sql.ToString()
                             Dim recdsAffected As Integer = cmd.ExecuteNonQuery()
                             recs_uploaded += recdsAffected
@@ -341,10 +342,10 @@ Public Class clsDB
                             sql.Append("VALUES (")
                             sql.Append(CInt(fields(0)) & ",") 'Subbasin ID
                             sql.Append(CInt(fields(1)) & ",") 'Watershed ID
-                            sql.Append(CSng(fields(2)) & ",") 'Slsur
-                            sql.Append(CSng(fields(3)) & ",") 'Lsur
-                            sql.Append(CSng(fields(4)) & ",") 'MELEV 
-                            sql.Append(CSng(fields(5)) & ")") 'RMELEV 
+                            sql.Append(Single.Parse(fields(2), CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture) & ",") 'Slsur
+                            sql.Append(Single.Parse(fields(3), CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture) & ",") 'Lsur
+                            sql.Append(Single.Parse(fields(4), CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture) & ",") 'MELEV 
+                            sql.Append(Single.Parse(fields(5), CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture) & ")") 'RMELEV 
                             cmd.CommandText = sql.ToString()
                             Dim recdsAffected As Integer = cmd.ExecuteNonQuery()
                             recs_uploaded += recdsAffected
@@ -371,17 +372,17 @@ Public Class clsDB
                             sql.Append(CInt(fields(3)) & ",") 'TRGID
                             sql.Append(CInt(fields(4)) & ",") 'CONTROL
                             sql.Append(CInt(fields(5)) & ",") 'LAKEFG
-                            sql.Append(CSng(fields(6)) & ",") 'DEPINIT_M
-                            sql.Append(CSng(fields(7)) & ",") 'LEN_M
-                            sql.Append(CSng(fields(8)) & ",") 'SLOPE
-                            sql.Append(CSng(fields(9)) & ",") 'WID_M
-                            sql.Append(CSng(fields(10)) & ",") 'DEP_M
-                            sql.Append(CSng(fields(11)) & ",") 'R1
-                            sql.Append(CSng(fields(12)) & ",") 'R2
-                            sql.Append(CSng(fields(13)) & ",") 'W1
-                            sql.Append(CSng(fields(14)) & ",") 'Manning's n
-                            sql.Append(CSng(fields(15)) & ",") 'Crrat
-                            sql.Append(CSng(fields(16)) & ",") 'ks
+                            sql.Append(Single.Parse(fields(6), CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture) & ",") 'DEPINIT_M
+                            sql.Append(Single.Parse(fields(7), CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture) & ",") 'LEN_M
+                            sql.Append(Single.Parse(fields(8), CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture) & ",") 'SLOPE
+                            sql.Append(Single.Parse(fields(9), CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture) & ",") 'WID_M
+                            sql.Append(Single.Parse(fields(10), CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture) & ",") 'DEP_M
+                            sql.Append(Single.Parse(fields(11), CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture) & ",") 'R1
+                            sql.Append(Single.Parse(fields(12), CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture) & ",") 'R2
+                            sql.Append(Single.Parse(fields(13), CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture) & ",") 'W1
+                            sql.Append(Single.Parse(fields(14), CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture) & ",") 'Manning's n
+                            sql.Append(Single.Parse(fields(15), CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture) & ",") 'Crrat
+                            sql.Append(Single.Parse(fields(16), CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture) & ",") 'ks
                             sql.Append("0.0,") 'IrrigWD
                             sql.Append("0.0)") 'IrrigDEP
                             cmd.CommandText = sql.ToString()
@@ -549,7 +550,7 @@ Public Class clsDB
                             sql.Append("VALUES (")
                             sql.Append(CInt(fields(0)) & ",") 'Subbasin ID 
                             sql.Append(CInt(fields(1)) & ",") 'WSTNUM
-                            sql.Append(CSng(fields(2)) & ",") 'Fraction
+                            sql.Append(Single.Parse(fields(2), CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture) & ",") 'Fraction
                             sql.Append(CInt(fields(3)) & ")") 'WSRank
                             cmd.CommandText = sql.ToString()
                             Dim recdsAffected As Integer = cmd.ExecuteNonQuery()
@@ -571,7 +572,7 @@ Public Class clsDB
                             sql.Append("VALUES (")
                             sql.Append(CInt(fields(0)) & ",") 'WSTNUM
                             If Not fields(1) Is String.Empty Then
-                                sql.Append(CSng(fields(1)) & ")") 'Elevation
+                                sql.Append(Single.Parse(fields(1), CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture) & ")") 'Elevation
                             Else
                                 sql.Append("0.0)") 'Elevation
                             End If
@@ -594,8 +595,8 @@ Public Class clsDB
                             sql.Append("(DELUID, PREMULT, PETMULT) ")
                             sql.Append("VALUES (")
                             sql.Append(CInt(fields(0)) & ",") 'DELUID
-                            sql.Append(CInt(fields(1)) & ",") 'PREMULT
-                            sql.Append(CInt(fields(2)) & ")") 'PETMULT
+                            sql.Append(Single.Parse(fields(1), CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture) & ",") 'PREMULT
+                            sql.Append(Single.Parse(fields(2), CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture) & ")") 'PETMULT
                             cmd.CommandText = sql.ToString()
                             Dim recdsAffected As Integer = cmd.ExecuteNonQuery()
                             recs_uploaded += recdsAffected

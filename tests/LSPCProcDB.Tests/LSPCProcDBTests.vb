@@ -77,6 +77,7 @@ Public Class LSPCProcDBTests
             "@TABLE=WeatherFileStructure", "@WFILETYPE,WCOLUMN,WPARMID", "1,1,1", "1,2,2",
             "@TABLE=WeatherCombinations", "@WSTNUM,WFILENUM,WFILEID", "1,1,1",
             "@TABLE=WeatherMapping", "@SUBBASIN,WSTNUM,FRACTION,WSRANK", "101,1,1,1", "102,1,1,1",
+            "@TABLE=WeatherMultipliers_DELUID", "@DELUID,PREMULT,PETMULT", "1,1.05,0.9",
             "@TABLE=SelDischarge", "@PERMIT,PIPE,SUBBASIN", "'AL0001','001',101", "'AL0002','001',102",
             "@TABLE=USERLIST-SedClass", "@SedClass", "1", "2", "3"})
         Return setup
@@ -86,12 +87,13 @@ Public Class LSPCProcDBTests
     ''' Runs the program in batch mode and answers each dialog it opens with Enter; returns the dialogs' titles.
     ''' A run that opens no dialog for 10 s after its last one is stopped, and reported as not ended.
     ''' </summary>
-    Private Function RunBatch(setup As String, ByRef exited As Boolean) As List(Of String)
+    Private Function RunBatch(setup As String, ByRef exited As Boolean, Optional lang As String = Nothing) As List(Of String)
         Dim si As New ProcessStartInfo("mono", """" & Path.Combine(fx.OutDir, "Plugins", "LSPC", "LSPCProcDB.exe") & """ """ & setup & """")
         si.UseShellExecute = False
         si.RedirectStandardOutput = True
         si.EnvironmentVariables("DISPLAY") = fx.Display
         si.EnvironmentVariables("MONO_IOMAP") = "all"
+        If lang IsNot Nothing Then si.EnvironmentVariables("LANG") = lang
         Dim titles As New List(Of String)
         Dim root As String = Tool("search --maxdepth 0 --name .*").Trim()
         Using p As Process = Process.Start(si)
@@ -172,6 +174,7 @@ Public Class LSPCProcDBTests
         Assert.Equal({"01/01/2000 00:00:00|12/31/2000 00:00:00|60"}, Query(db, "SELECT RUNSTART, RUNEND, DELT_MIN FROM [Simulation Time]"))
         Assert.Equal({"1", "2", "3"}, Query(db, "SELECT SedClass FROM [USERLIST-SedClass] ORDER BY SedClass"))
         Assert.Equal({"2"}, Query(db, "SELECT COUNT(*) FROM ReachModel WHERE IrrigWD = 0"))
+        Assert.Equal({"1|1.05|0.9"}, Query(db, "SELECT DELUID, PREMULT, PETMULT FROM WeatherMultipliers_DELUID"))
 
         ' derived tables: every subbasin's land uses (by its DEFID in LandUseMap) with DWQID 0, each selected
         ' parameter's DWQID and each non-water-quality PSQID below 104
@@ -199,6 +202,18 @@ Public Class LSPCProcDBTests
         Assert.True(exited)
         Assert.Equal({""}, dialogs)                      ' "Uploaded Tables To <database>" only
         Assert.Equal({"3"}, Query(db, "SELECT COUNT(*) FROM Landuse"))
+    End Sub
+
+    <Fact>
+    Public Sub UploadUnderACultureWithADecimalCommaKeepsTheValues()
+        Dim dir As String = NewProject()
+        Dim db As String = Path.Combine(dir, "model.mdb")
+        Dim exited As Boolean
+        Dim dialogs As List(Of String) = RunBatch(WriteSetup(dir, db), exited, "de_DE.UTF-8")
+
+        Assert.True(exited)
+        Assert.Equal({""}, dialogs)                      ' "Uploaded Tables To <database>" only
+        Assert.Equal({"101|21|3.25", "101|41|12.5", "102|41|8"}, Query(db, "SELECT SUBBASIN, LUCODE, AREA_AC FROM Landuse ORDER BY SUBBASIN, LUCODE"))
     End Sub
 
     <Fact>
