@@ -156,7 +156,7 @@ Public Class frmLSPCrun
             Dim procLSPC As New Process
             With procLSPC.StartInfo
                 .FileName = LSPCexe
-                .Arguments = inputFile
+                .Arguments = """" & inputFile & """"
                 .WorkingDirectory = System.IO.Path.Combine(AppFolder, "Plugins\LSPC")
                 .CreateNoWindow = False
                 ' With shell execute off, FileName must be the full executable path. The working
@@ -210,9 +210,9 @@ Public Class frmLSPCrun
 
     Private Function SelectOutFolder(ByVal outdir As String) As String
         Dim folderName As String = outdir
-        ' The folder is created first so the dialog can open on it. Cancel returns the original
+        ' A named folder is created first so the dialog can open on it. Cancel returns the original
         ' path.
-        If My.Computer.FileSystem.DirectoryExists(outdir) = False Then
+        If outdir <> String.Empty AndAlso My.Computer.FileSystem.DirectoryExists(outdir) = False Then
             My.Computer.FileSystem.CreateDirectory(outdir)
         End If
 
@@ -231,7 +231,7 @@ Public Class frmLSPCrun
         Try
             Dim lstDel As New List(Of Integer)
             For Each item As DataGridViewRow In dgvInput.SelectedRows
-                lstDel.Add(item.Index)
+                lstDel.Add(tblLSPCInp.Rows.IndexOf(CType(item.DataBoundItem, DataRowView).Row))
             Next
             ' Rows are removed from the highest index down, so earlier removals don't shift the
             ' indexes still to be removed.
@@ -339,6 +339,11 @@ Public Class frmLSPCrun
         End If
     End Sub
 
+    Private Sub dgvInput_Sorted(ByVal sender As Object, ByVal e As System.EventArgs) Handles dgvInput.Sorted
+        ' Mono raises no RowsAdded for the sorted rows, so the buttons are set here too.
+        Call dgvInput_RowsAdded(dgvInput, Nothing)
+    End Sub
+
     Private Sub dgvInput_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles dgvInput.MouseDown
         If e.Button = MouseButtons.Left Then
             Dim ht As DataGridView.HitTestInfo = dgvInput.HitTest(e.X, e.Y)
@@ -352,7 +357,7 @@ Public Class frmLSPCrun
                 Debug.WriteLine("datagrid click at row=" & ht.RowIndex.ToString & ", col=" & ht.ColumnIndex.ToString & ", out=" & OldOutdir)
                 ' Only the table cell changes here. lstOutFolder keeps the folder in the file until
                 ' btnRun compares the two and rewrites the file.
-                tblLSPCInp.Rows.Item(curRow).Item(1) = SelectOutFolder(OldOutdir)
+                CType(dgvInput.Rows(curRow).DataBoundItem, DataRowView).Row.Item(1) = SelectOutFolder(OldOutdir)
 
             End If
         End If

@@ -24,8 +24,7 @@ namespace LSPCModel
                 Console.Error.WriteLine("usage: LSPCModel50.exe <input file (.inp or .inp_run)> | <model database (.mdb)>");
                 return 2;
             }
-            // The callers pass the path unquoted, so a path with spaces arrives as several arguments.
-            string arg = string.Join(" ", args).Replace('\\', Path.DirectorySeparatorChar);
+            string arg = args[0].Replace('\\', Path.DirectorySeparatorChar);
             try
             {
                 if (arg.EndsWith(".mdb", StringComparison.OrdinalIgnoreCase))

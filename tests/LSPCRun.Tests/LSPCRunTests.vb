@@ -36,12 +36,14 @@ Public Class LSPCRunTests
         Return inp
     End Function
 
-    ' ---- queue: add an input file and see its output folder, refuse a duplicate, delete a row, clear
+    ' ---- queue: add an input file and see its output folder, refuse a duplicate, delete a row of the sorted
+    ' grid, pick a folder for a file that names none, clear
     <Fact>
     Public Sub QueueInputFiles()
         Dim dir As String = NewFolder()
         WriteInput(dir, "a.inp", Path.Combine(dir, "outA") & "/")
         WriteInput(dir, "b.inp", Path.Combine(dir, "outB") & "/")
+        File.WriteAllLines(Path.Combine(dir, "d.inp"), {"c nsws   nrch    nrgroup    nlgroup    nlandp", "1   1   1   1   2"})
         AppDriver.Run(NameOf(QueueScript), dir)
         Directory.Delete(dir, True)
     End Sub
@@ -63,9 +65,11 @@ Public Class LSPCRunTests
         AppDriver.AnswerOpenFile(b)
         Assert.Equal(2, AppDriver.Rows().Count)
 
+        ' the grid sorted by input file, last first, as by two clicks on the header: its second row is a
         AppDriver.UI(Sub()
+                         AppDriver.Grid.Sort(AppDriver.Grid.Columns(0), ComponentModel.ListSortDirection.Descending)
                          AppDriver.Grid.ClearSelection()
-                         AppDriver.Grid.Rows(0).Selected = True
+                         AppDriver.Grid.Rows(1).Selected = True
                      End Sub)
         AppDriver.Click("btnDel")
         Assert.Equal({b & "|" & Path.Combine(dir, "outB") & "/"}, AppDriver.Rows())
@@ -75,19 +79,28 @@ Public Class LSPCRunTests
         AppDriver.AnswerOpenFile(a)
         Assert.Equal(2, AppDriver.Rows().Count)
 
+        ' an input file without the output folder line: the row has no folder, and one can be picked for it
+        AppDriver.Later(Sub() AppDriver.Click("btnAdd"))
+        AppDriver.AnswerOpenFile(Path.Combine(dir, "d.inp"))
+        Dim d As Integer = AppDriver.Rows().IndexOf(Path.Combine(dir, "d.inp") & "|")
+        AppDriver.PressCell(d, 1)
+        AppDriver.AnswerFolder(dir)
+        Assert.Equal(dir, AppDriver.Rows()(d).Split("|"c)(1))
+
         AppDriver.Click("btnClear")
         Assert.Empty(AppDriver.Rows())
         Assert.False(AppDriver.UI(Function() AppDriver.Ctl(Of Button)(AppDriver.MainForm, "btnRun").Enabled))
     End Sub
 
-    ' ---- run: a row deleted, one row's output folder changed to a subfolder of its old one, the other kept;
-    ' the model runs on the rows left, and a second Run writes into the same folder again
+    ' ---- run: a row deleted, one row's output folder changed (in the sorted grid) to a subfolder of its old one,
+    ' the other kept, its file's name with a space; the model runs on the rows left, and a second Run writes
+    ' into the same folder again
     <Fact>
     Public Sub RunModels()
         Dim dir As String = NewFolder()
         Dim inpA As String = WriteInput(dir, "a.inp", Path.Combine(dir, "outA") & "/")
         WriteInput(dir, "b.inp", Path.Combine(dir, "outB") & "/")
-        Dim inpC As String = WriteInput(dir, "c.inp", Path.Combine(dir, "outC") & "/")
+        Dim inpC As String = WriteInput(dir, "c 1.inp", Path.Combine(dir, "outC") & "/")
         Dim inpCText As String = File.ReadAllText(inpC)
         Dim chosen As String = Path.Combine(dir, "outA", "chosen")
         Directory.CreateDirectory(chosen)
@@ -109,7 +122,7 @@ Public Class LSPCRunTests
     Public Shared Sub RunScript()
         Dim dir As String = AppDriver.Data(0)
         Dim chosen As String = Path.Combine(dir, "outA", "chosen")
-        For Each inp As String In {"a.inp", "b.inp", "c.inp"}
+        For Each inp As String In {"a.inp", "b.inp", "c 1.inp"}
             AppDriver.Later(Sub() AppDriver.Click("btnAdd"))
             AppDriver.AnswerOpenFile(Path.Combine(dir, inp))
         Next
@@ -118,9 +131,11 @@ Public Class LSPCRunTests
                          AppDriver.Grid.Rows(1).Selected = True
                      End Sub)
         AppDriver.Click("btnDel")
-        AppDriver.PressCell(0, 1)
+        ' the grid sorted by input file, last first: row 1 is a.inp
+        AppDriver.UI(Sub() AppDriver.Grid.Sort(AppDriver.Grid.Columns(0), ComponentModel.ListSortDirection.Descending))
+        AppDriver.PressCell(1, 1)
         AppDriver.AnswerFolder(chosen)
-        Assert.Equal(chosen, AppDriver.Rows()(0).Split("|"c)(1))
+        Assert.Equal(chosen, AppDriver.Rows()(1).Split("|"c)(1))
 
         For run As Integer = 1 To 2
             AppDriver.Click("btnRun")
