@@ -46,6 +46,11 @@ Public Class clsDB
         Debug.WriteLine(msg)
     End Sub
 
+    ''' <summary>A decimal of the setup file, which is written with a point, as a Jet SQL literal in any culture.</summary>
+    Private Shared Function InvariantSingle(ByVal value As String) As String
+        Return Single.Parse(value, CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture)
+    End Function
+
     Private Sub WriteStatus(ByVal msg As String)
         lblStatus.Text = msg
         lblStrip.Refresh()
@@ -258,7 +263,7 @@ Public Class clsDB
                             sql.Append(CInt(fields(0)) & ",")
                             sql.Append(CInt(fields(1)) & ",")
                             sql.Append(fields(2).ToString + ",")
-                            sql.Append(Single.Parse(fields(3), CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture) & ")")
+                            sql.Append(InvariantSingle(fields(3)) & ")")
                             cmd.CommandText = sql.ToString()
                             Dim recdsAffected As Integer = cmd.ExecuteNonQuery()
                             recs_uploaded += recdsAffected
@@ -300,8 +305,8 @@ Public Class clsDB
                             sql.Append(fields(1).ToString + ",") 'description
                             sql.Append(CInt(fields(2)) & ",") 'LUCODE
                             sql.Append(fields(3).ToString + ",") 'LUDESC
-                            sql.Append(Single.Parse(fields(4), CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture) & ",") 'LU_PCT
-                            sql.Append(Single.Parse(fields(5), CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture) & ")") 'PERIMP
+                            sql.Append(InvariantSingle(fields(4)) & ",") 'LU_PCT
+                            sql.Append(InvariantSingle(fields(5)) & ")") 'PERIMP
                             cmd.CommandText = sql.ToString()
                             Dim recdsAffected As Integer = cmd.ExecuteNonQuery()
                             recs_uploaded += recdsAffected
@@ -342,10 +347,10 @@ Public Class clsDB
                             sql.Append("VALUES (")
                             sql.Append(CInt(fields(0)) & ",") 'Subbasin ID
                             sql.Append(CInt(fields(1)) & ",") 'Watershed ID
-                            sql.Append(Single.Parse(fields(2), CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture) & ",") 'Slsur
-                            sql.Append(Single.Parse(fields(3), CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture) & ",") 'Lsur
-                            sql.Append(Single.Parse(fields(4), CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture) & ",") 'MELEV 
-                            sql.Append(Single.Parse(fields(5), CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture) & ")") 'RMELEV 
+                            sql.Append(InvariantSingle(fields(2)) & ",") 'Slsur
+                            sql.Append(InvariantSingle(fields(3)) & ",") 'Lsur
+                            sql.Append(InvariantSingle(fields(4)) & ",") 'MELEV 
+                            sql.Append(InvariantSingle(fields(5)) & ")") 'RMELEV 
                             cmd.CommandText = sql.ToString()
                             Dim recdsAffected As Integer = cmd.ExecuteNonQuery()
                             recs_uploaded += recdsAffected
@@ -372,17 +377,17 @@ Public Class clsDB
                             sql.Append(CInt(fields(3)) & ",") 'TRGID
                             sql.Append(CInt(fields(4)) & ",") 'CONTROL
                             sql.Append(CInt(fields(5)) & ",") 'LAKEFG
-                            sql.Append(Single.Parse(fields(6), CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture) & ",") 'DEPINIT_M
-                            sql.Append(Single.Parse(fields(7), CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture) & ",") 'LEN_M
-                            sql.Append(Single.Parse(fields(8), CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture) & ",") 'SLOPE
-                            sql.Append(Single.Parse(fields(9), CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture) & ",") 'WID_M
-                            sql.Append(Single.Parse(fields(10), CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture) & ",") 'DEP_M
-                            sql.Append(Single.Parse(fields(11), CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture) & ",") 'R1
-                            sql.Append(Single.Parse(fields(12), CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture) & ",") 'R2
-                            sql.Append(Single.Parse(fields(13), CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture) & ",") 'W1
-                            sql.Append(Single.Parse(fields(14), CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture) & ",") 'Manning's n
-                            sql.Append(Single.Parse(fields(15), CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture) & ",") 'Crrat
-                            sql.Append(Single.Parse(fields(16), CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture) & ",") 'ks
+                            sql.Append(InvariantSingle(fields(6)) & ",") 'DEPINIT_M
+                            sql.Append(InvariantSingle(fields(7)) & ",") 'LEN_M
+                            sql.Append(InvariantSingle(fields(8)) & ",") 'SLOPE
+                            sql.Append(InvariantSingle(fields(9)) & ",") 'WID_M
+                            sql.Append(InvariantSingle(fields(10)) & ",") 'DEP_M
+                            sql.Append(InvariantSingle(fields(11)) & ",") 'R1
+                            sql.Append(InvariantSingle(fields(12)) & ",") 'R2
+                            sql.Append(InvariantSingle(fields(13)) & ",") 'W1
+                            sql.Append(InvariantSingle(fields(14)) & ",") 'Manning's n
+                            sql.Append(InvariantSingle(fields(15)) & ",") 'Crrat
+                            sql.Append(InvariantSingle(fields(16)) & ",") 'ks
                             sql.Append("0.0,") 'IrrigWD
                             sql.Append("0.0)") 'IrrigDEP
                             cmd.CommandText = sql.ToString()
@@ -550,7 +555,7 @@ Public Class clsDB
                             sql.Append("VALUES (")
                             sql.Append(CInt(fields(0)) & ",") 'Subbasin ID 
                             sql.Append(CInt(fields(1)) & ",") 'WSTNUM
-                            sql.Append(Single.Parse(fields(2), CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture) & ",") 'Fraction
+                            sql.Append(InvariantSingle(fields(2)) & ",") 'Fraction
                             sql.Append(CInt(fields(3)) & ")") 'WSRank
                             cmd.CommandText = sql.ToString()
                             Dim recdsAffected As Integer = cmd.ExecuteNonQuery()
@@ -572,7 +577,7 @@ Public Class clsDB
                             sql.Append("VALUES (")
                             sql.Append(CInt(fields(0)) & ",") 'WSTNUM
                             If Not fields(1) Is String.Empty Then
-                                sql.Append(Single.Parse(fields(1), CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture) & ")") 'Elevation
+                                sql.Append(InvariantSingle(fields(1)) & ")") 'Elevation
                             Else
                                 sql.Append("0.0)") 'Elevation
                             End If
@@ -595,8 +600,8 @@ Public Class clsDB
                             sql.Append("(DELUID, PREMULT, PETMULT) ")
                             sql.Append("VALUES (")
                             sql.Append(CInt(fields(0)) & ",") 'DELUID
-                            sql.Append(Single.Parse(fields(1), CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture) & ",") 'PREMULT
-                            sql.Append(Single.Parse(fields(2), CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture) & ")") 'PETMULT
+                            sql.Append(InvariantSingle(fields(1)) & ",") 'PREMULT
+                            sql.Append(InvariantSingle(fields(2)) & ")") 'PETMULT
                             cmd.CommandText = sql.ToString()
                             Dim recdsAffected As Integer = cmd.ExecuteNonQuery()
                             recs_uploaded += recdsAffected
